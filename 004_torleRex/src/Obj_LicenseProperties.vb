@@ -185,9 +185,8 @@ Public NotInheritable Class obj_LicenseProperties
          ' The root tag is the class name, so renaming the class changes it.
          Dim ivName As String = Me.GetType.Name
          ivReturn = "<" & ivName & ">" & Environment.NewLine
-         ' This writes the assembly's version, not the licence's MajorVersion. ParseXML uses
-         ' its major number to pick the layout.
-         Dim ivThis As String = My.Application.Info.Version.ToString
+         ' This writes the layout version 4 that ParseXML reads, not the licence's MajorVersion.
+         Dim ivThis As String = "4.0"
          ivReturn &= "<Version>" & ivThis & "</Version>" & Environment.NewLine
 
          ivThis = NameOf(App)

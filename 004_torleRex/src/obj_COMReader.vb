@@ -120,6 +120,26 @@ GoES:
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Opens the port and keeps it open until the reading is cancelled; errors are reported as
+    ''' progress with the message in UserState.
+    ''' </summary>
+    Private Sub DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs)
+        Try
+            _PortObject = New SerialPort(_Port, _BaudRate)
+            _PortObject.Open()
+            Do Until _bk.CancellationPending
+                Thread.Sleep(100)
+            Loop
+        Catch ex As Exception
+            _bk.ReportProgress(0, ex.Message)
+        End Try
+        Try
+            If _PortObject IsNot Nothing AndAlso _PortObject.IsOpen Then _PortObject.Close()
+        Catch ex As Exception
+        End Try
+    End Sub
 #End Region
 
 #Region "Initialize defaults"

@@ -20,6 +20,26 @@ Public NotInheritable Class obj_DownloadTray
     Private _BytesReceived As Double
     Private _TotalBytes As Double
 
+    ''' <summary>
+    ''' Shows the tray icon with its Cancel menu and starts the download on a worker thread.
+    ''' </summary>
+    Public Sub New(ByVal ivRemoteFile As String, ByVal ivLocalFolder As IO.DirectoryInfo, ByVal ivDictionary As obj_Dictionary)
+        _RemoteFile = ivRemoteFile
+        _LocalFolder = ivLocalFolder
+        _Dictionary = ivDictionary
+
+        _MainMenu_Cancel = New ToolStripMenuItem(_Dictionary.Get("Cancel"))
+        _MainMenu = New ContextMenuStrip()
+        _MainMenu.Items.Add(_MainMenu_Cancel)
+        _Tray = New NotifyIcon() With {.Icon = My.Resources.download, .Text = _Dictionary.Get("Download"), .ContextMenuStrip = _MainMenu, .Visible = True}
+        AddHandler Me.ThreadExit, AddressOf AppContext_ThreadExit
+
+        _Worker = New BackgroundWorker() With {.WorkerSupportsCancellation = True}
+        AddHandler _Worker.DoWork, AddressOf DoWork
+        AddHandler _Worker.RunWorkerCompleted, AddressOf RunWorkerCompleted
+        _Worker.RunWorkerAsync()
+    End Sub
+
     Private Sub AppContext_ThreadExit(sender As Object, e As EventArgs)
         '> Ensure the NotifyIcon is removed
         _Tray.Visible = False
@@ -47,11 +67,11 @@ Public NotInheritable Class obj_DownloadTray
             AddHandler _DownloadDialog.OnBytesReceivedChanged, AddressOf BytesReceivedChanged
             AddHandler _DownloadDialog.OnTotalBytesChanged, AddressOf TotalBytesChanged
             _DownloadDialog.DownloadFile()
-            ' Polls every 100 ms until the download sets a result other than None. Only this
+            ' Polls every 100 ms until the download sets a result other than Unset. Only this
             ' worker thread blocks, and the loop never ends if no result is set.
             Do
                 Threading.Thread.Sleep(100)
-            Loop While _DownloadDialog.Result = lib_Web.eDownloadResult.None
+            Loop While _DownloadDialog.Result = lib_Web.eDownloadResult.Unset
             md_App.pAppLog.Add(lvTab & "ErrorMessage=" & _DownloadDialog.ErrorMessage)
             ' LocalFile can be Nothing, so its path is logged only when set.
             If _DownloadDialog.LocalFile IsNot Nothing Then
