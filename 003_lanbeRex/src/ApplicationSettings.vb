@@ -590,6 +590,18 @@ Partial Public NotInheritable Class obj_CommandList
     Overrides Function Equals(ByVal obj As Object) As Boolean
         Return Equals(obj, 0.001, 1.0)
     End Function
+    ''' <summary>
+    ''' True when obj is an obj_CommandList with as many commands, each equal within the tolerances
+    ''' to the one at its index.
+    ''' </summary>
+    Overloads Function Equals(ByVal obj As Object, ByVal ivTolerance As Double, ByVal ivAngleToleranceDegrees As Double) As Boolean
+        Dim item As obj_CommandList = TryCast(obj, obj_CommandList)
+        If item Is Nothing OrElse item.Count <> Count Then Return False
+        For i As Integer = 0 To Count - 1
+            If Not _objlist.Item(i).Equals(item(i), ivTolerance, ivAngleToleranceDegrees) Then Return False
+        Next 'i
+        Return True
+    End Function
     Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)

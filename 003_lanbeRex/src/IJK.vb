@@ -107,6 +107,17 @@ Public NotInheritable Class IJK
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an IJK whose components lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As IJK = TryCast(obj, IJK)
+        If item Is Nothing Then Return False
+        Return torleRex.lib_Math.IsOnTolerance(_I, item.I, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_J, item.J, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_K, item.K, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)

@@ -150,6 +150,17 @@ DiscardBadItem:
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an XYZ whose coordinates lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As XYZ = TryCast(obj, XYZ)
+        If item Is Nothing Then Return False
+        Return torleRex.lib_Math.IsOnTolerance(_X, item.X, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Y, item.Y, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Z, item.Z, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     Public Overloads Sub Dispose() Implements System.IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
@@ -342,9 +353,9 @@ DiscardBadItem:
                 If pointInitArray Is Nothing OrElse pointInitArray.Length <> 3 Then GoTo DiscardBadItem
             End If
             ' The property is passed ByRef, so its parsed value is copied back into the item.
-            If lib_Convert.DoubleTryParse(pointInitArray(0), item.X) = False Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(pointInitArray(1), item.Y) = False Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(pointInitArray(2), item.Z) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(pointInitArray(0), item.X) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(pointInitArray(1), item.Y) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(pointInitArray(2), item.Z) = False Then GoTo DiscardBadItem
             Return True
         Catch ex As Exception
 
@@ -370,9 +381,9 @@ DiscardBadItem:
 
             ' Parsing goes into locals and the item is rebuilt only when all three succeed. On
             ' failure item ends as Nothing.
-            If lib_Convert.DoubleTryParse(ivX, dX) = False Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(ivY, dY) = False Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(ivZ, dZ) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(ivX, dX) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(ivY, dY) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(ivZ, dZ) = False Then GoTo DiscardBadItem
             item = New XYZ(dX, dY, dZ)
 
             Return True
@@ -407,17 +418,17 @@ DiscardBadItem:
                 ' Passing a property ByRef copies it in and writes the parsed value back when
                 ' the call returns, so item.X receives the result; a failed parse falls back
                 ' to the default of 0.0.
-                If lib_Convert.DoubleTryParse(elVal, item.X) = False Then
+                If lib_Math.DoubleTryParse(elVal, item.X) = False Then
                     item.X = iXYZDefault.X
                 End If
                 iPos = 0
                 elVal = lib_XML.GetElement(iPos, "Y", ivXMLContent)
-                If lib_Convert.DoubleTryParse(elVal, item.Y) = False Then
+                If lib_Math.DoubleTryParse(elVal, item.Y) = False Then
                     item.Y = iXYZDefault.Y
                 End If
                 iPos = 0
                 elVal = lib_XML.GetElement(iPos, "Z", ivXMLContent)
-                If lib_Convert.DoubleTryParse(elVal, item.Z) = False Then
+                If lib_Math.DoubleTryParse(elVal, item.Z) = False Then
                     item.Z = iXYZDefault.Z
                 End If
 
@@ -595,6 +606,17 @@ DiscardBadItem:
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an LWH whose values lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As LWH = TryCast(obj, LWH)
+        If item Is Nothing Then Return False
+        Return torleRex.lib_Math.IsOnTolerance(_Length, item.Length, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Width, item.Width, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Height, item.Height, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     Public Overloads Sub Dispose() Implements System.IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
@@ -688,9 +710,9 @@ DiscardBadItem:
             ' unlike XYZ.TryParse.
             pointInitArray = ivString.Split(Char.Parse("'"))
             If pointInitArray Is Nothing OrElse pointInitArray.Length <> 3 Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(pointInitArray(0), item.Length) = False Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(pointInitArray(1), item.Width) = False Then GoTo DiscardBadItem
-            If lib_Convert.DoubleTryParse(pointInitArray(2), item.Height) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(pointInitArray(0), item.Length) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(pointInitArray(1), item.Width) = False Then GoTo DiscardBadItem
+            If lib_Math.DoubleTryParse(pointInitArray(2), item.Height) = False Then GoTo DiscardBadItem
             Return True
         Catch ex As Exception
 
@@ -716,19 +738,19 @@ DiscardBadItem:
             If iVersion.Major = 7 Then
                 iPos = 0
                 elVal = lib_XML.GetElement(iPos, "Length", ivXMLContent)
-                If lib_Convert.DoubleTryParse(elVal, item.Length) = False Then
+                If lib_Math.DoubleTryParse(elVal, item.Length) = False Then
                     item.Length = iLWHDefault.Length
                 End If
                 iPos = 0
                 elVal = lib_XML.GetElement(iPos, "Width", ivXMLContent)
-                If lib_Convert.DoubleTryParse(elVal, item.Width) = False Then
+                If lib_Math.DoubleTryParse(elVal, item.Width) = False Then
                     item.Width = iLWHDefault.Width
                 End If
                 iPos = 0
                 elVal = lib_XML.GetElement(iPos, "Height", ivXMLContent)
                 ' A missing or unparseable Height becomes 0.0 from a fresh LWH, not NaN, so
                 ' the result still passes IsValid.
-                If lib_Convert.DoubleTryParse(elVal, item.Height) = False Then
+                If lib_Math.DoubleTryParse(elVal, item.Height) = False Then
                     item.Height = iLWHDefault.Height
                 End If
 

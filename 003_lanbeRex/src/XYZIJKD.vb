@@ -174,6 +174,16 @@ Public NotInheritable Class XYZIJKD
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an XYZIJKD whose location, direction and thickness lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As XYZIJKD = TryCast(obj, XYZIJKD)
+        If item Is Nothing Then Return False
+        Return _Location.Equals(item.Location, ivTolerance) AndAlso _Direction.Equals(item.Direction, ivTolerance) AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Thickness, item.Thickness, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)

@@ -14,6 +14,14 @@ Module _Declares
     ' Decimal Resolution
     Friend Const cDefaultDecimalResolution As Integer = 12
 
+    ''' <summary>
+    ''' Value.FormatNumber(decimals), the same text as lib_Math.FormatNumber.
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Friend Function FormatNumber(ivValue As Double, ivDecimalResolution As Integer) As String
+        Return torleRex.lib_Math.FormatNumber(ivValue, ivDecimalResolution)
+    End Function
+
 #End Region
 
 
@@ -111,4 +119,14 @@ Public Enum eView As Integer
     Right = 4
     Front = 5
     Back = 6
+End Enum
+
+''' <summary>
+''' Results that GP_Get adds to Rhino.Input.GetResult, cast into it; the values stay clear of
+''' GetResult's own.
+''' </summary>
+Public Enum gp_CustomGetResult As Integer
+    Enter = 1001
+    Undo = 1002
+    Redo = 1003
 End Enum

@@ -218,6 +218,27 @@ Partial Public NotInheritable Class exPlane
         Return Me.Equals(obj, 0.001, 1.0)
     End Function
 
+    ''' <summary>
+    ''' True when obj, an exPlane or a Rhino plane, has its origin within ivTolerance and its X and Y
+    ''' axes within ivAngleToleranceDegrees of this plane's. The names are not compared.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double, ivAngleToleranceDegrees As Double) As Boolean
+        Dim lvOther As Plane
+        If TypeOf obj Is exPlane Then
+            lvOther = DirectCast(obj, exPlane).Plane()
+        ElseIf TypeOf obj Is Plane Then
+            lvOther = DirectCast(obj, Plane)
+        Else
+            Return False
+        End If
+        Dim lvThis As Plane = Me.Plane()
+        If Not lvThis.IsValid OrElse Not lvOther.IsValid Then Return False
+        Dim lvAngle As Double = Rhino.RhinoMath.ToRadians(ivAngleToleranceDegrees)
+        Return lvThis.Origin.DistanceTo(lvOther.Origin) <= ivTolerance AndAlso
+               Vector3d.VectorAngle(lvThis.XAxis, lvOther.XAxis) <= lvAngle AndAlso
+               Vector3d.VectorAngle(lvThis.YAxis, lvOther.YAxis) <= lvAngle
+    End Function
+
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)

@@ -547,7 +547,7 @@ Public NotInheritable Class lib_3D
 
                 Dim vPlaneSpsTolerance As Plane
                 vPlaneSpsTolerance = New Plane(vQuadSphere.Vertices(i), Vector3d.XAxis)
-                Dim vCPO As CurveIntersections
+                Dim vCPO As Intersect.CurveIntersections
                 ' A plane through the vertex facing X finds the guide point at the vertex's X.
                 vCPO = Intersect.Intersection.CurvePlane(vSpsGuideCurve, vPlaneSpsTolerance, ivTolerance)
 

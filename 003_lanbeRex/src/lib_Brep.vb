@@ -748,7 +748,7 @@ Public Class lib_Brep
                     End If
                     If vSubValues(0).ToLower = "refittolerance" Then
                         Dim vDblFromString As Double
-                        If lib_Convert.DoubleTryParse(vSubValues(1), vDblFromString) Then _
+                        If lib_Math.DoubleTryParse(vSubValues(1), vDblFromString) Then _
                         vScriptOptions = vScriptOptions.Replace("RefitTolerance=0.01", "RefitTolerance=" & vDblFromString.ToString)
                     End If
                     If vSubValues(0).ToLower = "rebuildcount" Then
@@ -893,7 +893,7 @@ Public Class lib_Brep
                     End If
                     If vSubValues(0).ToLower = "refittolerance" Then
                         Dim vDblFromString As Double
-                        If lib_Convert.DoubleTryParse(vSubValues(1), vDblFromString) Then _
+                        If lib_Math.DoubleTryParse(vSubValues(1), vDblFromString) Then _
                         vScriptOptions = vScriptOptions.Replace("RefitTolerance=0.01", "RefitTolerance=" & vDblFromString.ToString)
                     End If
                     If vSubValues(0).ToLower = "rebuildcount" Then

@@ -179,9 +179,9 @@ Public NotInheritable Class lib_Grading
                 Select Case lResult
                     Case lib_Math.eToleranceResult.Unset
                         Return LWH.Unset
-                    Case lib_Math.eToleranceResult.BiggerThan
+                    Case lib_Math.eToleranceResult.Lower
                         lAutoCalcXScale += ivTolerance / 1000
-                    Case lib_Math.eToleranceResult.SmallerThan
+                    Case lib_Math.eToleranceResult.Higher
                         lAutoCalcXScale -= ivTolerance / 1000
                     ' The X factor is settled first. The ball curve is only tuned while the bottom
                     ' length is on tolerance, and a later YZ change can push the bottom length
@@ -193,9 +193,9 @@ Public NotInheritable Class lib_Grading
                                 Return LWH.Unset
                             Case lib_Math.eToleranceResult.OnTolerance
                                 Exit Do
-                            Case lib_Math.eToleranceResult.BiggerThan
+                            Case lib_Math.eToleranceResult.Lower
                                 lAutoCalcYZScale += ivTolerance / 1000
-                            Case lib_Math.eToleranceResult.SmallerThan
+                            Case lib_Math.eToleranceResult.Higher
                                 lAutoCalcYZScale -= ivTolerance / 1000
                         End Select
                 End Select

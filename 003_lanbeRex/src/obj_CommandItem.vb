@@ -111,6 +111,26 @@ Partial Public NotInheritable Class obj_CommandItem
         Return Equals(obj, 0.001, 1.0)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_CommandItem with the same command, condition, variable and curve
+    ''' options, its value and point within ivTolerance and its plane within both tolerances. A
+    ''' point or plane left unset on both sides counts as equal.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double, ivAngleToleranceDegrees As Double) As Boolean
+        Dim item As obj_CommandItem = TryCast(obj, obj_CommandItem)
+        If item Is Nothing Then Return False
+        If _CommandType <> item.CommandType OrElse _Condition <> item.Condition OrElse _VariableName <> item.VariableName OrElse
+           _VariableValue <> item.VariableValue OrElse _CurveOrientation <> item.CurveOrientation OrElse
+           _CurveQuadrant <> item.CurveQuadrant OrElse _CurveExtensionStyle <> item.CurveExtensionStyle Then Return False
+        If IsOnTolerance(_Value, item.Value, ivTolerance) <> eToleranceResult.OnTolerance Then Return False
+        If Not (_Point.IsValid = False AndAlso item.Point.IsValid = False) AndAlso Not _Point.Equals(item.Point, ivTolerance) Then Return False
+        If TypeOf _Plane Is exPlane AndAlso TypeOf item.Plane Is exPlane Then
+            Dim lvPlane As exPlane = _Plane
+            Return (lvPlane.IsValid = False AndAlso item.Plane.IsValid = False) OrElse lvPlane.Equals(item.Plane, ivTolerance, ivAngleToleranceDegrees)
+        End If
+        Return Object.Equals(_Plane, item.Plane)
+    End Function
+
     Public Sub Dispose() Implements System.IDisposable.Dispose
         ' Do not change this code. Put cleanup code in Dispose(disposing As Boolean) Sub.
         Dispose(True)
@@ -814,7 +834,7 @@ Partial Public NotInheritable Class obj_CommandItem
                 If b = False Then item.Plane = defaultItem.Plane
                 'value
                 i = 0 : s = lib_XML.GetElement(i, "Value", ivXMLContent)
-                b = lib_Convert.DoubleTryParse(s, item.Value)
+                b = lib_Math.DoubleTryParse(s, item.Value)
                 If b = False Then item.Value = defaultItem.Value
             ElseIf item.CommandType = eCommandType.Mirror Then
                 i = 0 : s = lib_XML.GetElement(i, "Plane", ivXMLContent)
@@ -843,17 +863,17 @@ Partial Public NotInheritable Class obj_CommandItem
             ElseIf item.CommandType = eCommandType.CrvOverlap Then
                 'value
                 i = 0 : s = lib_XML.GetElement(i, "Value", ivXMLContent)
-                b = lib_Convert.DoubleTryParse(s, item.Value)
+                b = lib_Math.DoubleTryParse(s, item.Value)
                 If b = False Then item.Value = defaultItem.Value
             ElseIf item.CommandType = eCommandType.CrvToPolyline Then
                 'value
                 i = 0 : s = lib_XML.GetElement(i, "Value", ivXMLContent)
-                b = lib_Convert.DoubleTryParse(s, item.Value)
+                b = lib_Math.DoubleTryParse(s, item.Value)
                 If b = False Then item.Value = defaultItem.Value
             ElseIf item.CommandType = eCommandType.CrvDivideByLength Then
                 'value
                 i = 0 : s = lib_XML.GetElement(i, "Value", ivXMLContent)
-                b = lib_Convert.DoubleTryParse(s, item.Value)
+                b = lib_Math.DoubleTryParse(s, item.Value)
                 If b = False Then item.Value = defaultItem.Value
             ElseIf item.CommandType = eCommandType.CrvDivideByCount Then
                 'value
@@ -868,7 +888,7 @@ Partial Public NotInheritable Class obj_CommandItem
                 If b = False Then item.Point = defaultItem.Point
                 'value
                 i = 0 : s = lib_XML.GetElement(i, "Value", ivXMLContent)
-                b = lib_Convert.DoubleTryParse(s, item.Value)
+                b = lib_Math.DoubleTryParse(s, item.Value)
                 If b = False Then item.Value = defaultItem.Value
                 'curve extension style
                 i = 0 : s = lib_XML.GetElement(i, "CurveExtensionStyle", ivXMLContent)

@@ -686,7 +686,7 @@ invalid_entry:
             ' culture, invariant, keeps its reading because the test is strict.
             For ctr = 0 To _NumericCulture.Count - 1
                 Try
-                    Call lib_Convert.DoubleTryParse(ivValue, _NumericCulture(ctr), peV)
+                    Call torleRex.lib_Math.DoubleTryParse(ivValue, _NumericCulture(ctr), peV)
                     ' A culture that yields NaN is skipped rather than treated as a reading.
                     If Not Double.IsNaN(peV) Then
                         Dim inte As Double = Math.Truncate(peV)

@@ -312,11 +312,11 @@ ErrorHandler:
 			' splits into three parts and is rejected.
 			If Not strList.Length = 4 Then GoTo ErrorHandler
 
-			If Not lib_Convert.DoubleTryParse(strList(0), item.Reference) Then GoTo ErrorHandler
+			If Not lib_Math.DoubleTryParse(strList(0), item.Reference) Then GoTo ErrorHandler
 
-			If Not lib_Convert.doubleTryParse(strList(1), item.Start) Then GoTo ErrorHandler
-			If Not lib_Convert.doubleTryParse(strList(2), item.End) Then GoTo ErrorHandler
-			If Not lib_Convert.doubleTryParse(strList(3), item.Step) Then GoTo ErrorHandler
+			If Not lib_Math.doubleTryParse(strList(1), item.Start) Then GoTo ErrorHandler
+			If Not lib_Math.doubleTryParse(strList(2), item.End) Then GoTo ErrorHandler
+			If Not lib_Math.doubleTryParse(strList(3), item.Step) Then GoTo ErrorHandler
 
 			' SUCCESS
 			Return True
@@ -369,7 +369,7 @@ ErrorHandler:
 				ivRunningIdx = 0
 				Dim ivElement = "Reference"
 				outStr = lib_XML.GetElement(ivRunningIdx, ivElement, ivXMLContent)
-				If Not lib_Convert.DoubleTryParse(outStr, item.Reference) Then GoTo ErrorHandler
+				If Not lib_Math.DoubleTryParse(outStr, item.Reference) Then GoTo ErrorHandler
 
 
 				' The index is set back to 0 before each GetElement call, so no lookup starts
@@ -377,17 +377,17 @@ ErrorHandler:
 				ivRunningIdx = 0
 				ivElement = "Start"
 				outStr = lib_XML.GetElement(ivRunningIdx, ivElement, ivXMLContent)
-				If Not lib_Convert.DoubleTryParse(outStr, item.Start) Then GoTo ErrorHandler
+				If Not lib_Math.DoubleTryParse(outStr, item.Start) Then GoTo ErrorHandler
 
 				ivRunningIdx = 0
 				ivElement = "End"
 				outStr = lib_XML.GetElement(ivRunningIdx, ivElement, ivXMLContent)
-				If Not lib_Convert.doubleTryParse(outStr, item.End) Then GoTo ErrorHandler
+				If Not lib_Math.doubleTryParse(outStr, item.End) Then GoTo ErrorHandler
 
 				ivRunningIdx = 0
 				ivElement = "Step"
 				outStr = lib_XML.GetElement(ivRunningIdx, ivElement, ivXMLContent)
-				If Not lib_Convert.doubleTryParse(outStr, item.Step) Then GoTo ErrorHandler
+				If Not lib_Math.doubleTryParse(outStr, item.Step) Then GoTo ErrorHandler
 
 				'-----------------------
 

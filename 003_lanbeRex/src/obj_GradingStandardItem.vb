@@ -92,6 +92,17 @@ Public NotInheritable Class obj_GradingStandardItem : Implements IDisposable
         Return Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_GradingStandardItem with the same Id (ignoring case), name and flags and its range and increments within ivTolerance.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As obj_GradingStandardItem = TryCast(obj, obj_GradingStandardItem)
+        If item Is Nothing Then Return False
+        Return _AllowEdit = item.AllowEdit AndAlso String.Equals(_Id, item.Id, StringComparison.OrdinalIgnoreCase) AndAlso _UserName = item.UserName AndAlso
+               _HalfSize = item.HalfSize AndAlso torleRex.lib_Math.IsOnTolerance(_Minimum, item.Minimum, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso torleRex.lib_Math.IsOnTolerance(_Maximum, item.Maximum, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               _Increments.Equals(item.Increments, ivTolerance)
+    End Function
+
 #Region "Destructor"
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
         Me.Dispose(True)
@@ -318,8 +329,8 @@ Public NotInheritable Class obj_GradingStandardItem : Implements IDisposable
             item.Id = iGuid.ToString
             item.UserName = List(2)
             If Boolean.TryParse(List(3), item.HalfSize) = False Then GoTo QuitError
-            If lib_Convert.DoubleTryParse(List(4), item.Minimum) = False Then GoTo QuitError
-            If lib_Convert.DoubleTryParse(List(5), item.Maximum) = False Then GoTo QuitError
+            If lib_Math.DoubleTryParse(List(4), item.Minimum) = False Then GoTo QuitError
+            If lib_Math.DoubleTryParse(List(5), item.Maximum) = False Then GoTo QuitError
             If obj_LastIncrements.TryParse(List(6), item.Increments) = False Then GoTo QuitError
             Return True
         Catch ex As Exception

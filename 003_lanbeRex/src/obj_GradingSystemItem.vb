@@ -55,9 +55,9 @@ Public NotInheritable Class obj_GradingSystemItem
             Dim Z As Double
             ' A failed conversion keeps the Id and UserName already set and falls through to
             ' LWH.Unset below.
-            If Not lib_Convert.DoubleTryParse(ivIncrementsX, X) Then Exit Try
-            If Not lib_Convert.DoubleTryParse(ivIncrementsY, Y) Then Exit Try
-            If Not lib_Convert.DoubleTryParse(ivIncrementsZ, Z) Then Exit Try
+            If Not lib_Math.DoubleTryParse(ivIncrementsX, X) Then Exit Try
+            If Not lib_Math.DoubleTryParse(ivIncrementsY, Y) Then Exit Try
+            If Not lib_Math.DoubleTryParse(ivIncrementsZ, Z) Then Exit Try
             _Increments = New LWH(X, Y, Z)
             Exit Sub
         Catch ex As Exception
@@ -204,8 +204,8 @@ Public NotInheritable Class obj_GradingSystemItem
             item.UserName = Sz(1)
             If Not LWH.TryParse(Sz(2), item.Increments) Then Exit Try
             If Sz.Length = 5 Then
-                If Not lib_Convert.DoubleTryParse(Sz(3), item.Minimum) Then Exit Try
-                If Not lib_Convert.DoubleTryParse(Sz(4), item.Maximum) Then Exit Try
+                If Not lib_Math.DoubleTryParse(Sz(3), item.Minimum) Then Exit Try
+                If Not lib_Math.DoubleTryParse(Sz(4), item.Maximum) Then Exit Try
             End If
             Return True
         Catch ex As Exception
@@ -252,11 +252,11 @@ Public NotInheritable Class obj_GradingSystemItem
                 Index = 0
                 Element = "Minimum"
                 ValueXML = lib_XML.GetElement(Index, Element, ivXMLContent)
-                If Not lib_Convert.DoubleTryParse(ValueXML, item.Minimum) Then item.Minimum = Def.Minimum
+                If Not lib_Math.DoubleTryParse(ValueXML, item.Minimum) Then item.Minimum = Def.Minimum
                 Index = 0
                 Element = "Maximum"
                 ValueXML = lib_XML.GetElement(Index, Element, ivXMLContent)
-                If Not lib_Convert.DoubleTryParse(ValueXML, item.Maximum) Then item.Maximum = Def.Maximum
+                If Not lib_Math.DoubleTryParse(ValueXML, item.Maximum) Then item.Maximum = Def.Maximum
                 Index = 0
                 Element = "Increments"
                 ValueXML = lib_XML.GetElement(Index, Element, ivXMLContent)

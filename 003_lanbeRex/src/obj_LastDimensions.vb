@@ -69,6 +69,23 @@ Partial Public NotInheritable Class obj_LastDimensions
         Return [Equals](obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_LastDimensions whose measurements lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As obj_LastDimensions = TryCast(obj, obj_LastDimensions)
+        If item Is Nothing Then Return False
+        Return torleRex.lib_Math.IsOnTolerance(_Size, item.Size, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_StickLength, item.StickLength, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_BottomLength, item.BottomLength, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Width, item.Width, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Ball, item.Ball, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Waist, item.Waist, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Instep, item.Instep, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Toe, item.Toe, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Heel, item.Heel, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
@@ -188,23 +205,23 @@ Partial Public NotInheritable Class obj_LastDimensions
             If bits Is Nothing OrElse bits.Length <> 9 Then Exit Try
             '*********************************************************
             'Size
-            If lib_Convert.DoubleTryParse(bits(0), item.Size) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(0), item.Size) = False Then Exit Try
             'StickLength
-            If lib_Convert.DoubleTryParse(bits(1), item.StickLength) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(1), item.StickLength) = False Then Exit Try
             'BottomLength
-            If lib_Convert.DoubleTryParse(bits(2), item.BottomLength) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(2), item.BottomLength) = False Then Exit Try
             'Width
-            If lib_Convert.DoubleTryParse(bits(3), item.Width) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(3), item.Width) = False Then Exit Try
             'Ball
-            If lib_Convert.DoubleTryParse(bits(4), item.Ball) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(4), item.Ball) = False Then Exit Try
             'Waist
-            If lib_Convert.DoubleTryParse(bits(5), item.Waist) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(5), item.Waist) = False Then Exit Try
             'Instep
-            If lib_Convert.DoubleTryParse(bits(6), item.Instep) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(6), item.Instep) = False Then Exit Try
             'Toe
-            If lib_Convert.DoubleTryParse(bits(7), item.Toe) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(7), item.Toe) = False Then Exit Try
             'Heel
-            If lib_Convert.DoubleTryParse(bits(8), item.Heel) = False Then Exit Try
+            If lib_Math.DoubleTryParse(bits(8), item.Heel) = False Then Exit Try
 
             Return True
         Catch ex As Exception

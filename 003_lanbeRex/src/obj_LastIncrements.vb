@@ -71,6 +71,19 @@ Public NotInheritable Class obj_LastIncrements : Implements IDisposable
         Return Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_LastIncrements whose increments lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As obj_LastIncrements = TryCast(obj, obj_LastIncrements)
+        If item Is Nothing Then Return False
+        Return torleRex.lib_Math.IsOnTolerance(_StickLength, item.StickLength, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Width, item.Width, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Ball, item.Ball, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Waist, item.Waist, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Instep, item.Instep, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
 #Region "Destructor"
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
         Me.Dispose(True)
@@ -172,11 +185,11 @@ Public NotInheritable Class obj_LastIncrements : Implements IDisposable
 
             ' When a property is passed ByRef, VB writes the parsed value back through the setter
             ' after the call.
-            If Not lib_Convert.DoubleTryParse(List(0), item.StickLength) Then GoTo QuitError
-            If Not lib_Convert.DoubleTryParse(List(1), item.Width) Then GoTo QuitError
-            If Not lib_Convert.DoubleTryParse(List(2), item.Ball) Then GoTo QuitError
-            If Not lib_Convert.DoubleTryParse(List(3), item.Waist) Then GoTo QuitError
-            If Not lib_Convert.DoubleTryParse(List(4), item.Instep) Then GoTo QuitError
+            If Not lib_Math.DoubleTryParse(List(0), item.StickLength) Then GoTo QuitError
+            If Not lib_Math.DoubleTryParse(List(1), item.Width) Then GoTo QuitError
+            If Not lib_Math.DoubleTryParse(List(2), item.Ball) Then GoTo QuitError
+            If Not lib_Math.DoubleTryParse(List(3), item.Waist) Then GoTo QuitError
+            If Not lib_Math.DoubleTryParse(List(4), item.Instep) Then GoTo QuitError
 
             Return True
         Catch ex As Exception

@@ -69,6 +69,17 @@ Public NotInheritable Class obj_Sample
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_Sample whose values lie within ivTolerance of these.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As obj_Sample = TryCast(obj, obj_Sample)
+        If item Is Nothing Then Return False
+        Return torleRex.lib_Math.IsOnTolerance(_X, item.X, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Y, item.Y, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               torleRex.lib_Math.IsOnTolerance(_Z, item.Z, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     '  ------------ Scipt from Tutorial
 
     Private _disposed As Boolean = False
@@ -225,9 +236,9 @@ Public NotInheritable Class obj_Sample
             If lArr Is Nothing OrElse lArr.Length <> 3 Then GoTo Skip
 
             '[2]
-            If Not torleRex.lib_Convert.DoubleTryParse(lArr(0), item.X) Then GoTo Skip
-            If Not torleRex.lib_Convert.DoubleTryParse(lArr(1), item.Y) Then GoTo Skip
-            If Not torleRex.lib_Convert.DoubleTryParse(lArr(2), item.Z) Then GoTo Skip
+            If Not torleRex.lib_Math.DoubleTryParse(lArr(0), item.X) Then GoTo Skip
+            If Not torleRex.lib_Math.DoubleTryParse(lArr(1), item.Y) Then GoTo Skip
+            If Not torleRex.lib_Math.DoubleTryParse(lArr(2), item.Z) Then GoTo Skip
 
             '[3] is Valid state
             Return True

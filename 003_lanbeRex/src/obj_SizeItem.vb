@@ -123,6 +123,16 @@ _Error:
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_SizeItem with the same state and its size, dimensions and factors within ivTolerance; the Id is not compared.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As obj_SizeItem = TryCast(obj, obj_SizeItem)
+        If item Is Nothing Then Return False
+        Return _Enabled = item.Enabled AndAlso torleRex.lib_Math.IsOnTolerance(_Size, item.Size, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
+               _Dimensions.Equals(item.Dimensions, ivTolerance) AndAlso _Factors.Equals(item.Factors, ivTolerance)
+    End Function
+
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
@@ -240,7 +250,7 @@ _Error:
 
                     lcPosition = 0
                     lcStr = lib_XML.GetElement(lcPosition, "Size", ivXMLContent)
-                    If Not (lib_Convert.DoubleTryParse(lcStr, item.Size)) Then
+                    If Not (lib_Math.DoubleTryParse(lcStr, item.Size)) Then
                         item.Size = oDefault.Size
                     End If
 

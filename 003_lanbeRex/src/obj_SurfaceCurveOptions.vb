@@ -72,6 +72,16 @@ Partial Public NotInheritable Class obj_SurfaceCurveOptions : Implements IDispos
         Return Me.Equals(obj, 0.001)
     End Function
 
+    ''' <summary>
+    ''' True when obj is an obj_SurfaceCurveOptions with the same option and points and its tolerances within ivTolerance.
+    ''' </summary>
+    Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
+        Dim item As obj_SurfaceCurveOptions = TryCast(obj, obj_SurfaceCurveOptions)
+        If item Is Nothing Then Return False
+        Return _Option = item.[Option] AndAlso _RebuildPoints = item.RebuildPoints AndAlso
+               torleRex.lib_Math.IsOnTolerance(_RefitTolerance, item.RefitTolerance, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso torleRex.lib_Math.IsOnTolerance(_RefitToleranceAngle, item.RefitToleranceAngle, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance
+    End Function
+
     Public Overrides Function ToString() As String
         Return ToString(12)
     End Function
@@ -191,8 +201,8 @@ Partial Public NotInheritable Class obj_SurfaceCurveOptions : Implements IDispos
                     If mParts.Length = 4 Then
                         If System.Enum.TryParse(mParts(0), item.Option) = False Then GoTo ErrorHandler
                         If Integer.TryParse(mParts(1), item.RebuildPoints) = False Then GoTo ErrorHandler
-                        If torleRex.lib_Convert.DoubleTryParse(mParts(2), item.RefitTolerance) = False Then GoTo ErrorHandler
-                        If torleRex.lib_Convert.DoubleTryParse(mParts(3), item.RefitToleranceAngle) = False Then GoTo ErrorHandler
+                        If torleRex.lib_Math.DoubleTryParse(mParts(2), item.RefitTolerance) = False Then GoTo ErrorHandler
+                        If torleRex.lib_Math.DoubleTryParse(mParts(3), item.RefitToleranceAngle) = False Then GoTo ErrorHandler
                         Return True
                     End If
                 End If
