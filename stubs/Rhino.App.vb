@@ -33,6 +33,11 @@ Namespace Rhino
 
         Public Shared Sub SetFocusToMainWindow()
         End Sub
+
+        ' Host side: Rhino has finished starting.
+        Public Shared Sub RaiseInitialized()
+            RaiseEvent Initialized(Nothing, EventArgs.Empty)
+        End Sub
     End Class
 
 End Namespace

@@ -5,10 +5,11 @@ Imports Rhino.Geometry
 Namespace Rhino
 
     Public NotInheritable Class RhinoDoc
-        ' Rhino always has a document open; a host may make a new one the active one.
+        ' Rhino always has a document open; a new document becomes the active one.
         Public Shared Property ActiveDoc As RhinoDoc = New RhinoDoc()
 
         Public Sub New()
+            ActiveDoc = Me
             Objects = New DocObjects.Tables.ObjectTable(Me)
             Layers = New DocObjects.Tables.LayerTable()
             Groups = New DocObjects.Tables.GroupTable()

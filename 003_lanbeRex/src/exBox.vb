@@ -138,7 +138,6 @@ Public NotInheritable Class exBox : Implements IDisposable
             If mTransf.IsValid = False Then Return Rhino.Geometry.Box.Unset
             Dim mBoundingBox As BoundingBox = New BoundingBox(_BoundingBox.Min, _BoundingBox.Max)
             If mBoundingBox.IsValid = False Then Return Rhino.Geometry.Box.Unset
-            mBoundingBox.Transform(mTransf)
             Dim mBox As Box = New Box(mBoundingBox)
             If mBox.IsValid = False Then Return Rhino.Geometry.Box.Unset
             mBox.Transform(mTransf)

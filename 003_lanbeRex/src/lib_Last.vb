@@ -13,7 +13,7 @@ Public NotInheritable Class lib_Last
     ''' <param name="ivRotationStep">in degrees *0,*30,*60,*90,*120,*150,*180</param>
     ''' <param name="iovPlane">the out Plane</param>
     Public Shared Function OrientXYZ(ByVal ivLastObjs As List(Of GeometryBase), ByVal ivRotationStep As Double, ByRef iovPlane As Plane) As Boolean
-        ' Every path, including a caught exception, ends at the single Return False.
+        ' True once the objects are oriented; bad input or a caught exception gives False.
         Try
             ' Null or empty input leaves iovPlane as the caller passed it.
             If ivLastObjs Is Nothing OrElse ivLastObjs.Count = 0 Then Exit Try
@@ -49,6 +49,7 @@ Public NotInheritable Class lib_Last
                 ' only repeat them.
                 For WBAngle As Double = 0 To 180 - ivRotationStep Step ivRotationStep
                     currentBBoxPlane = New Plane(Plane.WorldXY)
+                    currentBBoxPlane.Rotate(RhinoMath.ToRadians(WBAngle + ivRotationStep), Plane.WorldXY.Normal)
 
                     ' Each pass turns the duplicates by one further step, so the rotation builds
                     ' up: pass k sees a total turn of (k + 1) steps.
@@ -58,7 +59,7 @@ Public NotInheritable Class lib_Last
                         If index = 0 Then
                             BBox = workingGeomList(0).GetBoundingBox(True)
                         Else
-                            currentBBox = workingGeomList(0).GetBoundingBox(True)
+                            currentBBox = workingGeomList(index).GetBoundingBox(True)
                             BBox.Union(currentBBox)
                         End If
                     Next
@@ -89,7 +90,8 @@ Public NotInheritable Class lib_Last
                 MinAreaPlane = New Plane
 
                 For WBAngle As Double = 0 To 180 - ivRotationStep Step ivRotationStep
-                    currentBBoxPlane = New Plane(Plane.WorldYZ)
+                    currentBBoxPlane = New Plane(Plane.WorldXY)
+                    currentBBoxPlane.Rotate(RhinoMath.ToRadians(WBAngle + ivRotationStep), Plane.WorldYZ.Normal)
 
                     ' Same search, turning about the world YZ normal, the X axis.
                     TMatrix = Transform.Rotation(RhinoMath.ToRadians(ivRotationStep), Plane.WorldYZ.Normal, Point3d.Origin)
@@ -98,7 +100,7 @@ Public NotInheritable Class lib_Last
                         If index = 0 Then
                             BBox = workingGeomList(0).GetBoundingBox(True)
                         Else
-                            currentBBox = workingGeomList(0).GetBoundingBox(True)
+                            currentBBox = workingGeomList(index).GetBoundingBox(True)
                             BBox.Union(currentBBox)
                         End If
                     Next
@@ -126,7 +128,8 @@ Public NotInheritable Class lib_Last
                 MinAreaPlane = New Plane
 
                 For WBAngle As Double = 0 To 180 - ivRotationStep Step ivRotationStep
-                    currentBBoxPlane = New Plane(Plane.WorldZX)
+                    currentBBoxPlane = New Plane(Plane.WorldXY)
+                    currentBBoxPlane.Rotate(RhinoMath.ToRadians(WBAngle + ivRotationStep), Plane.WorldZX.Normal)
 
                     ' Same search, turning about the world ZX normal, the Y axis.
                     TMatrix = Transform.Rotation(RhinoMath.ToRadians(ivRotationStep), Plane.WorldZX.Normal, Point3d.Origin)
@@ -135,7 +138,7 @@ Public NotInheritable Class lib_Last
                         If index = 0 Then
                             BBox = workingGeomList(0).GetBoundingBox(True)
                         Else
-                            currentBBox = workingGeomList(0).GetBoundingBox(True)
+                            currentBBox = workingGeomList(index).GetBoundingBox(True)
                             BBox.Union(currentBBox)
                         End If
                     Next
@@ -154,16 +157,15 @@ Public NotInheritable Class lib_Last
             Loop Until c >= 3
 
             Dim BasePlane As New Plane(Plane.WorldXY)
-            ' The accumulated plane is applied to the objects once more after the loop.
-            TMatrix = Transform.PlaneToPlane(Plane.WorldXY, iovPlane)
+            ' The objects already carry the accumulated plane's transform from the loop.
             For c = 0 To ivLastObjs.Count - 1
-                ivLastObjs(c).Transform(TMatrix)
                 ' Only Brep objects are added to the active document; the others are transformed
                 ' but not added.
                 If ivLastObjs(c).ObjectType = Rhino.DocObjects.ObjectType.Brep Then
                     Rhino.RhinoDoc.ActiveDoc.Objects.AddBrep(ivLastObjs(c))
                 End If
             Next
+            Return True
         Catch ex As Exception
 
         End Try

@@ -511,7 +511,7 @@ Partial Public NotInheritable Class obj_CommandItem
                 If ivGeoPlane.IsValid = True Then
                     ' Maps world XY onto the stored plane, so geometry built around the world
                     ' origin lands on the plane origin with the plane's axes.
-                    tran = Rhino.Geometry.Transform.PlaneToPlane(Plane.WorldXY, ivGeoPlane)
+                    tran = Rhino.Geometry.Transform.PlaneToPlane(Rhino.Geometry.Plane.WorldXY, ivGeoPlane)
                     Return iovGeoBase.Transform(tran)
                 End If
             ElseIf Me._CommandType = eCommandType.Move Then

@@ -324,7 +324,7 @@ Public NotInheritable Class obj_GradingStandardItem : Implements IDisposable
             If List Is Nothing OrElse List.Length <> 7 Then GoTo QuitError
 
             Dim iGuid As Guid
-            If Boolean.TryParse(List(0), item.AllowEdit) = False Then GoTo QuitError
+            If Boolean.TryParse(List(0), item._AllowEdit) = False Then GoTo QuitError
             If Guid.TryParse(List(1), iGuid) = False Then GoTo QuitError
             item.Id = iGuid.ToString
             item.UserName = List(2)

@@ -258,7 +258,35 @@ Skip:
 
             item = New obj_Sample
 
-            Return True
+            Dim lTMP As String
+            Dim lPos As Integer
+
+            '[0] check the Version
+            lPos = 0
+            lTMP = torleRex.lib_XML.GetElement(lPos, "Version", ivXMLContent)
+            Dim lVersion As Version = Nothing
+            If Version.TryParse(lTMP, lVersion) Then
+
+                ' Only major version 7 is read. A missing or unreadable coordinate takes the
+                ' default of lItem.
+                If lVersion.Major = 7 Then
+
+                    lPos = 0
+                    lTMP = torleRex.lib_XML.GetElement(lPos, "X", ivXMLContent)
+                    If Not torleRex.lib_Math.DoubleTryParse(lTMP, item.X) Then item.X = lItem.X
+
+                    lPos = 0
+                    lTMP = torleRex.lib_XML.GetElement(lPos, "Y", ivXMLContent)
+                    If Not torleRex.lib_Math.DoubleTryParse(lTMP, item.Y) Then item.Y = lItem.Y
+
+                    lPos = 0
+                    lTMP = torleRex.lib_XML.GetElement(lPos, "Z", ivXMLContent)
+                    If Not torleRex.lib_Math.DoubleTryParse(lTMP, item.Z) Then item.Z = lItem.Z
+
+                    Return True
+                End If
+
+            End If
         Catch
         End Try
         item = Nothing

@@ -190,9 +190,9 @@ Public NotInheritable Class obj_SampleList
                     Dim lCount As Integer = 1
                     lPos = 0
                     Do
-                        ' Reads item1, item2 and so on in order, stopping at the first missing
-                        ' number. A gap therefore drops every later item.
-                        lTMP = torleRex.lib_XML.GetElement(lPos, "item" & lCount.ToString, ivXMLContent)
+                        ' Reads the obj_Sample elements ToXML writes, in order; GetElement moves
+                        ' lPos past each one.
+                        lTMP = torleRex.lib_XML.GetElement(lPos, "obj_Sample", ivXMLContent)
                         If lTMP Is Nothing Then Exit Do
                         lCount += 1
 

@@ -124,13 +124,13 @@ _Error:
     End Function
 
     ''' <summary>
-    ''' True when obj is an obj_SizeItem with the same state and its size, dimensions and factors within ivTolerance; the Id is not compared.
+    ''' True when obj is an obj_SizeItem with the same state and its size, dimensions and factors within ivTolerance; the Id is not compared, and Factors Unset on both sides count as equal.
     ''' </summary>
     Public Overloads Function Equals(obj As Object, ivTolerance As Double) As Boolean
         Dim item As obj_SizeItem = TryCast(obj, obj_SizeItem)
         If item Is Nothing Then Return False
         Return _Enabled = item.Enabled AndAlso torleRex.lib_Math.IsOnTolerance(_Size, item.Size, ivTolerance) = torleRex.lib_Math.eToleranceResult.OnTolerance AndAlso
-               _Dimensions.Equals(item.Dimensions, ivTolerance) AndAlso _Factors.Equals(item.Factors, ivTolerance)
+               _Dimensions.Equals(item.Dimensions, ivTolerance) AndAlso (Not _Factors.IsValid AndAlso Not item.Factors.IsValid OrElse _Factors.Equals(item.Factors, ivTolerance))
     End Function
 
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
