@@ -44,7 +44,7 @@ Public NotInheritable Class obj_PlugIn
             End If
         Next
 
-        _AppInfo = New obj_AppInfo(ivAssemblyInfo, TranslationCulture, obj_AppInfo.eAppType.PlugIn)
+        _AppInfo = New obj_AppInfo(ivAssemblyInfo, TranslationCulture, obj_AppInfo.eAppType.Unset)
 
         ' make sure the folder exists
         If Not _AppInfo.AppData.Exists Then

@@ -125,7 +125,7 @@ Public NotInheritable Class wf_About
             ' state at the time the dialog was shown.
             _Clipboard = _Plugin.License.AppAndLicenseData()
             Me.lbAppVersion.Text = _Plugin.d.Get("Version") & " " & _Plugin.AppInfo.AssemblyInfo.Version.ToString()
-            If _Plugin.AppInfo.Type = obj_AppInfo.eAppType.none Then
+            If _Plugin.AppInfo.Type = obj_AppInfo.eAppType.Unset Then
                 Me.lbAppType.Visible = False
             Else
                 Me.lbAppType.Text = _Plugin.d.Get(_Plugin.AppInfo.Type.ToString())
@@ -313,7 +313,7 @@ gExit:
         Try
             ' Errors are swallowed so the completion event is always raised and the "Searching for
             ' a license." placeholder always gets replaced.
-            _Plugin.License.ValidateLicense(obj_LicenseLocation.eLicenseLocation.all)
+            _Plugin.License.ValidateLicense(obj_LicenseLocation.All)
         Catch xErr As Exception
         End Try
         RaiseEvent GetLicense_Complete()
@@ -330,10 +330,10 @@ gExit:
             Me.lbLicenseType.Text = _Plugin.d.Get(_Plugin.License.Properties.Type.ToString())
             Me.lbLicenseSerialNumber.Text = _Plugin.License.SerialNumber()
             Me.lbLicenseInfo.Text = _Plugin.License.LicenseInfo
-            ' Commercial and Developer licenses hide both buttons, since btEvaluation is hidden by
+            ' Commercial and Not_For_Resale licenses hide both buttons, since btEvaluation is hidden by
             ' the designer. All other types show Buy, and show Evaluation only if AcceptEvaluation
             ' allows it.
-            If _Plugin.License.Properties.Type = obj_LicenseProperties.eLicenseType.Commercial Or _Plugin.License.Properties.Type = obj_LicenseProperties.eLicenseType.Developer Then
+            If _Plugin.License.Properties.Type = obj_LicenseProperties.eLicenseType.Commercial Or _Plugin.License.Properties.Type = obj_LicenseProperties.eLicenseType.Not_For_Resale Then
                 Me.btBuyLicense.Visible = False
             Else
                 If _Plugin.License.AcceptEvaluation Then
@@ -363,7 +363,7 @@ gExit:
                 Dim objDirInfo_Web_download As New DirectoryInfo(_Plugin.AppInfo.AppData.FullName & "\Web")
                 Dim objDirInfo_Telemetry_download As New DirectoryInfo(_Plugin.AppInfo.AppData.FullName & "\Telemetry")
                 Dim eDownloadResult = lib_Web.DownloadFile(strNewsURL, objDirInfo_Web_download, objDirInfo_Telemetry_download, _Plugin.d)
-                If eDownloadResult = lib_Web.eDownloadResult.ok Then
+                If eDownloadResult = lib_Web.eDownloadResult.Success Then
                     ' The timestamp is saved only on success, so a failed download is retried the
                     ' next time the dialog is shown.
                     My.Settings.wf_About_LastNewsUpdate = DateAndTime.Now.ToString()

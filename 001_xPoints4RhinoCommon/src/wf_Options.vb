@@ -352,11 +352,11 @@ Public NotInheritable Class wf_Options
                 Dim Cfg As obj_Updates = e.Result
                 ' Flags are tested in priority order and only one message is shown: connection
                 ' error, then info download errors, then SR, then new version.
-                If Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.ErrInternetConnection) Then
+                If Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.NoConnection) Then
                     MessageBox.Show(_PlugIn.d.Get("No internet connection."), My.Application.Info.CompanyName, MessageBoxButtons.OK, MessageBoxIcon.Information)
-                ElseIf Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.ErrInfoDownload) Or Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.ErrInfoFileNotFound) Or Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.ErrInfoFileIncorrect) Then
+                ElseIf Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.DownloadFailed) Or Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.ServerFailure) Or Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.DownloadFailed) Then
                     MessageBox.Show(_PlugIn.d.Get(String.Format(_PlugIn.d.Get("Failed to download {0}."), "update info")), My.Application.Info.CompanyName, MessageBoxButtons.OK, MessageBoxIcon.Information)
-                ElseIf Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.NewSR) Then
+                ElseIf Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.SRAvailable) Then
                     If MessageBox.Show(_PlugIn.d.Get("There is a new SR available.") & Environment.NewLine & _PlugIn.d.Get("Do you want to download it?"), My.Application.Info.CompanyName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                         Dim fbd As New FolderBrowserDialog
                         If fbd.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -371,12 +371,12 @@ Public NotInheritable Class wf_Options
                             ' The download goes into the chosen folder, with the Telemetry folder
                             ' under AppData passed as the second directory.
                             Dim Result As lib_Web.eDownloadResult = lib_Web.DownloadFile(Cfg.LastSRRemoteFile, LocalFolder, New DirectoryInfo(_PlugIn.AppInfo.AppData.FullName & "\Telemetry"), _PlugIn.d)
-                            If Result <> lib_Web.eDownloadResult.Completed Then
+                            If Result <> lib_Web.eDownloadResult.Success Then
                                 MessageBox.Show(_PlugIn.d.Get(String.Format(_PlugIn.d.Get("Failed to download {0}."), LocalFileTmp.Name)), My.Application.Info.CompanyName, MessageBoxButtons.OK, MessageBoxIcon.Information)
                             End If
                         End If
                     End If
-                ElseIf Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.NewVersion) Then
+                ElseIf Cfg.QueryResult.HasFlag(obj_Updates.eQueryResult.VersionAvailable) Then
                     If MessageBox.Show(_PlugIn.d.Get("There is a new version available.") & Environment.NewLine & _PlugIn.d.Get("Do you want to visit the product page?"), My.Application.Info.CompanyName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                         System.Diagnostics.Process.Start(Cfg.LastVersionPage)
                     End If

@@ -284,7 +284,7 @@ Public NotInheritable Class lib_IO
 
         Try
             If String.IsNullOrWhiteSpace(ivFileName) Then Return False
-            For Each rvItem As Char In Path.GetInvalidPathChars
+            For Each rvItem As Char In Path.GetInvalidFileNameChars
                 If ivFileName.IndexOf(rvItem) >= 0 Then Return False
             Next
             Return True
