@@ -3,21 +3,17 @@ Imports xPoints4Rhino_Common
 
 ' The parts share global state (settings, the loaded plug-in), so the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-<Assembly: PlugInDescription(DescriptionType.WebSite, "http://127.0.0.1:8765/")>
-
-''' <summary>
-''' Rhino's part in the tests: a plug-in of this assembly, loaded as the Common part's obj_PlugIn.
-''' </summary>
-Public Class TestPlugIn
-    Inherits PlugIn
-End Class
 
 Module TestHost
 
+    ''' <summary>
+    ''' Rhino's part in the tests: loads the import plug-in as Rhino does, which sets the Common
+    ''' part's MyOptions and MyPlugin.
+    ''' </summary>
     Public Function LoadCommon() As obj_PlugIn
         Rhino.RhinoDoc.ActiveDoc = New Rhino.RhinoDoc()
-        MyOptions = New obj_Options()
-        MyPlugin = New obj_PlugIn(New TestPlugIn(), New ApplicationServices.AssemblyInfo(GetType(TestPlugIn).Assembly))
+        Dim lvError As String = Nothing
+        If New xPoints4Rhino_Import.xPoints4RhinoPlugin().Load(lvError) <> LoadReturnCode.Success Then Throw New Exception(lvError)
         Return MyPlugin
     End Function
 
@@ -34,13 +30,14 @@ Module TestHost
     End Function
 
     ''' <summary>
-    ''' Answers the next modal dialog of type T, which the action opens, with ivAnswer.
+    ''' Answers the next modal dialog of type T (the first that ivWhich accepts), which the action
+    ''' opens, with ivAnswer.
     ''' </summary>
-    Public Sub AnswerDialog(Of T As Form)(ByVal ivAction As Action, ByVal ivAnswer As Action(Of T))
+    Public Sub AnswerDialog(Of T As Form)(ByVal ivAction As Action, ByVal ivAnswer As Action(Of T), Optional ByVal ivWhich As Func(Of T, Boolean) = Nothing)
         Dim lvFailure As Exception = Nothing
         Dim lvTimer As New Timer() With {.Interval = 50}
         AddHandler lvTimer.Tick, Sub()
-                                     Dim lvDialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                     Dim lvDialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(If(ivWhich, Function(f) True))
                                      If lvDialog Is Nothing OrElse Not lvDialog.Visible Then Return
                                      lvTimer.Stop()
                                      Try
@@ -54,6 +51,21 @@ Module TestHost
         ivAction()
         lvTimer.Dispose()
         If lvFailure IsNot Nothing Then Throw lvFailure
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next Open or Save file dialog, which the action opens, with the file name. Mono
+    ''' shows a file dialog as a form of its own that holds the dialog's name box and OK button.
+    ''' </summary>
+    Public Sub AnswerFileDialog(ByVal ivAction As Action, ByVal ivFileName As String)
+        Const lvFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        AnswerDialog(Of Form)(ivAction,
+                              Sub(lvForm)
+                                  Dim lvDialog As FileDialog = lvForm.GetType().GetField("owner", lvFlags).GetValue(lvForm)
+                                  CType(GetType(FileDialog).GetField("fileNameComboBox", lvFlags).GetValue(lvDialog), ComboBox).Text = ivFileName
+                                  CType(GetType(FileDialog).GetField("openSaveButton", lvFlags).GetValue(lvDialog), Button).PerformClick()
+                              End Sub,
+                              Function(lvForm) TypeOf lvForm.GetType().GetField("owner", lvFlags)?.GetValue(lvForm) Is FileDialog)
     End Sub
 
 End Module

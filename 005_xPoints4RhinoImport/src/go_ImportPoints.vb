@@ -3,7 +3,7 @@ Imports System.IO
 Imports Rhino
 Imports Rhino.Geometry
 Imports torleRex.lib_Math
-Imports lanbeRex.lib_Geo
+Imports lanbeRex.lib_GeoMath
 Imports lanbeRex.lib_Rhino
 Imports xPoints4Rhino_Common._Declares
 
@@ -180,8 +180,10 @@ Module go_ImportPoints
                     End If
 
                     ' A break record ends the current group. Its parsed values become the defaults
-                    ' for columns or tags missing from the next record.
-                    mPointLast = GetLineCoordinates(mCoordinatesContent_List(mFor), mPointLast, ivCP)
+                    ' for columns or tags missing from the next record; one that fails to parse
+                    ' (a plain "NEXT") leaves them as they were.
+                    m3DPoint = GetLineCoordinates(mCoordinatesContent_List(mFor), mPointLast, ivCP)
+                    If m3DPoint.Location.IsValid Then mPointLast = m3DPoint
                 Else
 
                     m3DPoint = GetLineCoordinates(mCoordinatesContent_List(mFor), mPointLast, ivCP)
@@ -601,7 +603,7 @@ Module go_ImportPoints
         Try
             mLineText = ivLineText
 
-            If ivCP.Format = xPoints4Rhino_Common.cp_IOPoints.eDataFormat.ASCII Then
+            If ivCP.Format = xPoints4Rhino_Common.cp_IOPoints.eDataFormat.Columns Then
                 Dim mSplitter As Char = torleRex.lib_Convert.ToChar(ivCP.ASCIIColumnSplitter)
                 Dim mColumnValues() As String = mLineText.Split(mSplitter)
 

@@ -512,7 +512,7 @@ FINE:
             ' combo's selection is then not read, so whatever index it holds is not validated.
             If _d.UnitsDirection = cp_IOPoints.eUnitsDirection.IJK Then
 
-                _d.AngleType = cp_IOPoints.eAngleType.None
+                _d.AngleType = cp_IOPoints.eAngleType.Unset
                 Me.cbAngleType.Enabled = False
 
             Else
@@ -616,7 +616,7 @@ FINE:
 
             End If
 
-            Me.pnColumnValues.Enabled = _d.Format = cp_IOPoints.eDataFormat.ColumnOrder
+            Me.pnColumnValues.Enabled = _d.Format = cp_IOPoints.eDataFormat.Columns
 
             ' ... - gbTransform ------------------------------------------------
 

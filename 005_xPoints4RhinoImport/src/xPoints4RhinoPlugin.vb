@@ -124,7 +124,7 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 
 		' Create Dialog Wildcard string like "ASCII XYZ Files (*.xyz; *.pts; *.txt)"
 		Dim oDialogWildCardString As String = _
-			MyPlugin.Resources.Get(MyOptions.Description) & _
+			MyPlugin.d.Get(MyOptions.Description) & _
 				" (" & oDialogMask & ")"
 
 
@@ -150,7 +150,7 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 		Try
 
 			'Validate License
-			MyPlugin.License.ValidateLicense(torleRex.obj_LicenseLocation.eLicenseLocation.RhinoImport)
+			MyPlugin.License.ValidateLicense(torleRex.obj_LicenseLocation.All)
 			If MyPlugin.License.Validated = False Then
 				go_About.ShowLicenseInfo(MyPlugin)
 				' Without a validated licence this leaves the Try and falls through to Return

@@ -134,7 +134,7 @@ Public Class CommonTests
         Using lvForm As New wf_About(MyPlugin)
             lvForm.Show()
             Assert.True(WaitFor(Function() lvForm.lbLicenseInfo.Text <> "Please wait..."))
-            Assert.Equal("Version " & GetType(TestPlugIn).Assembly.GetName().Version.ToString(), lvForm.lbAppVersion.Text)
+            Assert.Equal("Version " & GetType(xPoints4Rhino_Import.xPoints4RhinoPlugin).Assembly.GetName().Version.ToString(), lvForm.lbAppVersion.Text)
             Assert.Equal("Unable to validate local clock", lvForm.lbLicenseInfo.Text)
             Assert.True(lvForm.btBuyLicense.Visible)
 
