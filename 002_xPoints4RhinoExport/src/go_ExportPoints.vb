@@ -178,8 +178,8 @@ ReturnFalse:
     Friend Function exportPoints(ivCP As cp_IOPoints) As String
         Dim xERR_TotalMessage As String = Nothing
         Try
-            If ivCP.Objects.Count = 0 Then Throw New Exception(MyPlugin.L.Get("No valid objects to export. Unable To proceed."))
-            If ivCP.CoordinateObjs.Count = 0 Then Throw New Exception(MyPlugin.L.Get("No valid objects to export. Unable To proceed."))
+            If ivCP.Objects.Count = 0 Then Throw New Exception(MyPlugin.d.Get("No valid objects to export. Unable To proceed."))
+            If ivCP.CoordinateObjs.Count = 0 Then Throw New Exception(MyPlugin.d.Get("No valid objects to export. Unable To proceed."))
 
             Dim xDateTime As Date = Now
             Dim xAttr As New Rhino.DocObjects.ObjectAttributes
@@ -236,7 +236,7 @@ ReturnFalse:
             ' the normal plane.
             If xList_GeometryBase.Count = 0 AndAlso xExLine_Normals.Count = 0 Then ivCP.ThicknessObjs = New List(Of RhinoObject)
             If xList_GeometryBase.Count > 0 OrElse xExLine_Normals.Count > 0 Then
-                xMsg = MyPlugin.L.Get("Found {0} object(s) for normals.")
+                xMsg = MyPlugin.d.Get("Found {0} object(s) for normals.")
                 RhinoApp.WriteLine(String.Format(xMsg, (xList_GeometryBase.Count + xExLine_Normals.Count).ToString))
             End If
 
@@ -254,16 +254,16 @@ ReturnFalse:
                 Next
             End If
             If xList_GeometryBase_Thickness.Count > 0 OrElse xExLine_Thickness.Count > 0 Then
-                xMsg = MyPlugin.L.Get("Found {0} object(s) for thickness.")
+                xMsg = MyPlugin.d.Get("Found {0} object(s) for thickness.")
                 RhinoApp.WriteLine(String.Format(xMsg, (xList_GeometryBase_Thickness.Count + xExLine_Thickness.Count).ToString))
             End If
 
             If ivCP.MagnetObjs.Count > 0 Then
-                xMsg = MyPlugin.L.Get("Found {0} object(s) for normals magnet.")
+                xMsg = MyPlugin.d.Get("Found {0} object(s) for normals magnet.")
                 RhinoApp.WriteLine(String.Format(xMsg, (ivCP.MagnetObjs.Count).ToString))
             End If
 
-            xMsg = MyPlugin.L.Get("Found {0} valid object(s) to export.")
+            xMsg = MyPlugin.d.Get("Found {0} valid object(s) to export.")
             RhinoApp.WriteLine(String.Format(xMsg, (ivCP.CoordinateObjs.Count).ToString))
             If ivCP.CoordinateObjs.Count = 0 Then
                 xERR_TotalMessage = xMsg
@@ -295,7 +295,7 @@ ReturnFalse:
                     If EscPressed() Then GoTo ReturnError
 
                     If (Now).Subtract(xDateTime).Seconds >= 1 Then
-                        xMsg = MyPlugin.L.Get("Computing object {0}/{1} coordinate 1/1. Please wait...")
+                        xMsg = MyPlugin.d.Get("Computing object {0}/{1} coordinate 1/1. Please wait...")
                         RhinoApp.SetCommandPrompt(String.Format(xMsg, (xObjI + 1).ToString, ivCP.CoordinateObjs.Count.ToString))
                         xDateTime = Now
                     End If
@@ -352,7 +352,7 @@ ReturnFalse:
                         If EscPressed() Then GoTo ReturnError
 
                         If (Now).Subtract(xDateTime).Seconds >= 1 Then
-                            xMsg = MyPlugin.L.Get("Computing object {0}/{1} coordinate {2}/{3}. Please wait...")
+                            xMsg = MyPlugin.d.Get("Computing object {0}/{1} coordinate {2}/{3}. Please wait...")
                             RhinoApp.SetCommandPrompt(String.Format(xMsg, (xObjI + 1).ToString, ivCP.CoordinateObjs.Count.ToString, (xPointI + 1).ToString, xPointCloud.Count.ToString))
                             xDateTime = Now
                         End If
@@ -425,7 +425,7 @@ ReturnFalse:
                         End If
 
                         '//////// CREATE COORDINATES
-                        If ivCP.CoordinatesMethod = cp_IOPoints.eCoordinatesMethod.eDief_DistanceBetviven Then
+                        If ivCP.CoordinatesMethod = cp_IOPoints.eCoordinatesMethod.Uniform Then
                             xCoordinates = Nothing
                             Dim xLen As Double = xCrv.GetLength
                             If xLen > ivCP.DistanceBetweenCoordinates Then
@@ -467,7 +467,7 @@ ReturnFalse:
                         If EscPressed() Then GoTo ReturnError
 
                         If (Now).Subtract(xDateTime).Seconds >= 1 Then
-                            xMsg = MyPlugin.L.Get("Computing object {0}/{1} coordinate {2}/{3}. Please wait...")
+                            xMsg = MyPlugin.d.Get("Computing object {0}/{1} coordinate {2}/{3}. Please wait...")
                             RhinoApp.SetCommandPrompt(String.Format(xMsg, (xObjI + 1).ToString, ivCP.CoordinateObjs.Count.ToString, (xPointI + 1).ToString, xCoordinates.Length.ToString))
                             xDateTime = Now
                         End If
@@ -597,7 +597,7 @@ ReturnFalse:
                     End If
                 Next
                 If xUnifyErrors > 0 Then
-                    xMsg = MyPlugin.L.Get("Failed to uniformize {0} object(s) normals.")
+                    xMsg = MyPlugin.d.Get("Failed to uniformize {0} object(s) normals.")
                     RhinoApp.WriteLine(String.Format(xMsg, xUnifyErrors.ToString))
                 End If
             End If
@@ -606,7 +606,7 @@ ReturnFalse:
             '///////////////////////
             '//////// DEBUG ERRORS BUILD
             If xErrors_Coordinates.Count > 0 Then
-                xMsg = MyPlugin.L.Get("Failed to compute {0} coordinates.")
+                xMsg = MyPlugin.d.Get("Failed to compute {0} coordinates.")
                 _DebugErrors.Add(String.Format(xMsg, xErrors_Coordinates.Count.ToString))
                 xDebugItemCount += xErrors_Coordinates.Count
                 For xI = 0 To xErrors_Coordinates.Count - 1
@@ -614,7 +614,7 @@ ReturnFalse:
                 Next
             End If
             If xErrors_NormalIJK.Count > 0 Then
-                xMsg = MyPlugin.L.Get("Failed to compute {0} normals.")
+                xMsg = MyPlugin.d.Get("Failed to compute {0} normals.")
                 _DebugErrors.Add(String.Format(xMsg, xErrors_NormalIJK.Count.ToString))
                 xDebugItemCount += xErrors_NormalIJK.Count
                 For xI = 0 To xErrors_NormalIJK.Count - 1
@@ -622,7 +622,7 @@ ReturnFalse:
                 Next
             End If
             If xErrors_Thickness.Count > 0 Then
-                xMsg = MyPlugin.L.Get("Failed to compute {0} thickness.")
+                xMsg = MyPlugin.d.Get("Failed to compute {0} thickness.")
                 _DebugErrors.Add(String.Format(xMsg, xErrors_Thickness.Count.ToString))
                 xDebugItemCount += xErrors_Thickness.Count
                 For xI = 0 To xErrors_Thickness.Count - 1
@@ -631,7 +631,7 @@ ReturnFalse:
             End If
 
             If xDebugItemCount > 0 Then
-                xMsg = MyPlugin.L.Get("Found {0} export errors.")
+                xMsg = MyPlugin.d.Get("Found {0} export errors.")
                 RhinoApp.WriteLine(String.Format(xMsg, xDebugItemCount.ToString))
             End If
             '//////// DEBUG ERRORS BUILD
@@ -969,7 +969,7 @@ ReturnFalse:
                 _ObjectIndex = 0
 
 
-                If ivCP.Content(xT).Type = obj_ContentItem.eSectionType.eOnCabecalho Then
+                If ivCP.Content(xT).Type = obj_ContentItem.eSectionType.Head Then
                     For xI = 0 To ivCP.Content(xT).OnCoordinate.Count - 1
                         ' Header lines get no coordinate. Per-coordinate tokens such as [X] or [C]
                         ' stay as written, and [P] gives 1.
@@ -978,7 +978,7 @@ ReturnFalse:
                             xContentLines.Add(xTxt)
                         End If
                     Next
-                ElseIf ivCP.Content(xT).Type = obj_ContentItem.eSectionType.eOnObjeto Then
+                ElseIf ivCP.Content(xT).Type = obj_ContentItem.eSectionType.Body Then
 
                     ' The module field itself is the loop variable, because ReplaceExpressions
                     ' reads _ObjectIndex for [P].
@@ -1000,7 +1000,7 @@ ReturnFalse:
 
 
                             If (Now).Subtract(xDateTime).Seconds >= 1 Then
-                                xMsg = MyPlugin.L.Get("Writing object {0}/{1} coordinate {2}/{3}. Please wait...")
+                                xMsg = MyPlugin.d.Get("Writing object {0}/{1} coordinate {2}/{3}. Please wait...")
                                 RhinoApp.SetCommandPrompt(String.Format(xMsg, (_ObjectIndex + 1).ToString, xObjsInfo.Count.ToString, (_CoordinateIndex + 1).ToString, xObjsInfo(_ObjectIndex).Count.ToString))
                                 xDateTime = Now
                             End If
@@ -1071,7 +1071,7 @@ ReturnError:
             '///////////////////////////////////////////////
             '//////// INPUT ERROR CONDITIONAL
             If ivCP.Objects Is Nothing OrElse ivCP.Objects.Count = 0 Then
-                Throw New Exception(MyPlugin.L.Get("No valid objects to export. Unable To proceed."))
+                Throw New Exception(MyPlugin.d.Get("No valid objects to export. Unable To proceed."))
             End If
             '//////// INPUT ERROR CONDITIONAL
             '///////////////////////////////////////////////
@@ -1163,11 +1163,11 @@ ReturnError:
 
 
             If xObjSrfsCount > 0 Then
-                xMsg = MyPlugin.L.Get("Mesh objects are not supported for normals magnets.")
+                xMsg = MyPlugin.d.Get("Mesh objects are not supported for normals magnets.")
                 RhinoApp.WriteLine(xMsg)
             End If
             If xErrorObjsCount > 0 Then
-                xMsg = MyPlugin.L.Get("Only 3d objects, curves, points, pointsets and textdots are supported.")
+                xMsg = MyPlugin.d.Get("Only 3d objects, curves, points, pointsets and textdots are supported.")
                 RhinoApp.WriteLine(xMsg)
             End If
             '///////////////////////////////////////////////
@@ -1249,7 +1249,7 @@ ReturnError:
                     xIf_Expression = xFind.Substring(0, 3)
                     xIf_V1 = xFind.Substring(3, xFind.Length - 3)
                 Else
-                    xMsg = MyPlugin.L.Get("Expression '{0}' unknown.")
+                    xMsg = MyPlugin.d.Get("Expression '{0}' unknown.")
                     _DebugErrors.Add(String.Format(xMsg, xFind))
                     GoTo ReturnError
                 End If
@@ -1278,14 +1278,14 @@ ReturnError:
                     xIf_operator = "<"
                     xIf_V1 = xIf_V1.Substring(1, xIf_V1.Length - 1)
                 Else
-                    xMsg = MyPlugin.L.Get("Operator '{0}' unknown.")
+                    xMsg = MyPlugin.d.Get("Operator '{0}' unknown.")
                     _DebugErrors.Add(String.Format(xMsg, xIf_V1))
                     GoTo ReturnError
                 End If
                 If String.IsNullOrEmpty(xIf_operator) Then GoTo ReturnError
                 If String.IsNullOrEmpty(xIf_V1) Then GoTo ReturnError
                 If Not IsNumeric(xIf_V1) Then
-                    xMsg = MyPlugin.L.Get("Text '{0}' is not a number.")
+                    xMsg = MyPlugin.d.Get("Text '{0}' is not a number.")
                     _DebugErrors.Add(String.Format(xMsg, xIf_V1))
                     GoTo ReturnError
                 End If

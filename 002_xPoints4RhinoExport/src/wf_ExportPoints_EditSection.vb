@@ -157,7 +157,7 @@ Partial Friend Class wf_ExportPoints_EditSection
             ' Rings shows all three groups 105 px apart (100 high plus a 5 px gap). Other types
             ' show only On Coordinate, moved up to 90, and a shorter form. OK and Cancel are
             ' anchored to the bottom, so they follow the height.
-            If _d.Type = eSectionType.Rings Then
+            If _d.Type = eSectionType.Body Then
                 ' Move object elements
                 gbOnObjectStart.Location = New Point(10, 90)
                 gbOnObjectStart.Visible = True

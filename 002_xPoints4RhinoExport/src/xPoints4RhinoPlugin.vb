@@ -73,13 +73,13 @@ Public Class xPoints4RhinoPlugin
         Next
 
         Dim list = New FileTypeList
-        list.AddFileType(String.Concat(MyPlugin.Translate.Get(MyOptions.Description), " (", Allowed, ")"), ExtensionList, True)
+        list.AddFileType(String.Concat(MyPlugin.d.Get(MyOptions.Description), " (", Allowed, ")"), ExtensionList, True)
         Return list
     End Function
 
     Protected Overrides Function WriteFile(filename As String, index As Integer, doc As RhinoDoc, options As FileWriteOptions) As WriteFileResult
         Try
-            MyPlugin.License.ValidateLicense(obj_LicenseLocation.eLicenseLocation.DoNotCheck)
+            MyPlugin.License.ValidateLicense(obj_LicenseLocation.All)
             ' If the license is not validated, the license info is shown and Exit Try falls
             ' through to the Failure result below, so nothing is written.
             If Not MyPlugin.License.Validated Then
