@@ -698,7 +698,9 @@ ReturnFalse:
                             Dim xTransMatrix As Rhino.Geometry.Transform = Rhino.Geometry.Transform.PlaneToPlane(Rhino.Geometry.Plane.WorldXY, xrot_CombinePlane)
                             xTransMatrix.TryGetInverse(xrot_Translation)
                             If xrot_Translation.IsValid Then
-                                xObjsInfo(xI)(xJ).PlaneOnObject.Transform(xrot_Translation)
+                                Dim xPlaneOnObject As Rhino.Geometry.Plane = xObjsInfo(xI)(xJ).PlaneOnObject
+                                xPlaneOnObject.Transform(xrot_Translation)
+                                xObjsInfo(xI)(xJ).PlaneOnObject = xPlaneOnObject
                             End If
 
                         End If

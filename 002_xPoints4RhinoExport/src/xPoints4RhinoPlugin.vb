@@ -69,6 +69,7 @@ Public Class xPoints4RhinoPlugin
 
         For i As Integer = 0 To MyOptions.Extensions.Count - 1
             ExtensionList.Add(MyOptions.Extensions(i))
+            If i > 0 Then Allowed &= "; "
             Allowed &= "*." & MyOptions.Extensions(i)
         Next
 

@@ -12,6 +12,7 @@ Namespace Rhino.DocObjects
         Surface = 8
         Brep = &H10
         Mesh = &H20
+        Annotation = &H200
         TextDot = &H2000
         SubD = &H40000
         Cage = &H8000000

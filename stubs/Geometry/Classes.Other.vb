@@ -15,6 +15,12 @@ Namespace Rhino.Geometry
 
         Public Property ParentDimensionStyle As DocObjects.DimensionStyle
 
+        Public Overrides ReadOnly Property ObjectType As DocObjects.ObjectType
+            Get
+                Return DocObjects.ObjectType.Annotation
+            End Get
+        End Property
+
         Public Sub SetRichText(text As String, dimstyle As DocObjects.DimensionStyle)
             RichText = text
         End Sub
