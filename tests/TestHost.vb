@@ -18,6 +18,27 @@ Module TestHost
     End Function
 
     ''' <summary>
+    ''' Starts the site stand-in (stubs/WebSite/site) at the address the plug-ins name.
+    ''' </summary>
+    Public Function StartSite() As WebSite.obj_WebSite
+        Return New WebSite.obj_WebSite(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/WebSite/site"), 8765)
+    End Function
+
+    ''' <summary>
+    ''' Runs the action, which opens a message box, and answers it; returns the message.
+    ''' </summary>
+    Public Function AnswerMessage(ByVal ivAction As Action) As String
+        Dim lvText As String = Nothing
+        AnswerDialog(Of Form)(ivAction,
+                              Sub(lvMessage)
+                                  lvText = CStr(lvMessage.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(lvMessage))
+                                  lvMessage.Close()
+                              End Sub,
+                              Function(lvMessage) lvMessage.GetType().DeclaringType Is GetType(MessageBox))
+        Return lvText
+    End Function
+
+    ''' <summary>
     ''' Pumps the form's messages until the condition holds or ten seconds pass.
     ''' </summary>
     Public Function WaitFor(ByVal ivCondition As Func(Of Boolean)) As Boolean

@@ -67,8 +67,9 @@ Err:
 
             Dim lvProcess As New Process
             ' Runs this same executable as the helper, which must print an eDownloadResult value
-            ' as its only output.
-            lvProcess.StartInfo.FileName = My.Application.Info.DirectoryPath & "\" & My.Application.Info.AssemblyName & ".exe"
+            ' as its only output. Path.Combine keeps the helper's own folder as its base folder
+            ' under Mono too, where its libraries are found.
+            lvProcess.StartInfo.FileName = IO.Path.Combine(My.Application.Info.DirectoryPath, My.Application.Info.AssemblyName & ".exe")
             lvProcess.StartInfo.WorkingDirectory = My.Application.Info.DirectoryPath
             Dim lvArguments As String = " RemoteFile='" & ivRemoteFile & "'"
             lvArguments &= " LocalFolder='" & ivLocalFolder.FullName & "'"

@@ -223,6 +223,8 @@ Public NotInheritable Class obj_Updates
 
             Select Case lib_Web.DownloadFile(DownloadURI.AbsoluteUri, CurrentTemp, New DirectoryInfo(_AppInfo.AppData.FullName & "\Telemetry"), _Dictionary)
                 Case lib_Web.eDownloadResult.Success
+                    ' FileInfo keeps the state it read before the download.
+                    MyTempFile.Refresh()
                     If MyTempFile.Exists Then
                         Dim FileContent As String = Nothing
 

@@ -35,6 +35,7 @@ Public NotInheritable Class wf_DownloadFile
             '
             Me._Downloader = New System.Net.WebClient()
             AddHandler Me._Downloader.DownloadProgressChanged, AddressOf Downloader_ProgressChanged
+            AddHandler Me._Downloader.DownloadFileCompleted, AddressOf Downloader_Completed
         Catch ex As Exception
             Me._ErrorMessage = ex.Message
             Me._Result = eDownloadResult.Error
@@ -113,9 +114,8 @@ Public NotInheritable Class wf_DownloadFile
             ' /a/b.zip with folder C:\Tmp gives C:\Tmp\b.zip.
             Dim ltLocalFileName As String = Me._LocalFolder.FullName & "\" & ltRemoteUri.Segments(ltRemoteUri.Segments.Length - 1)
             Me._Downloader.DownloadFileAsync(ltRemoteUri, ltLocalFileName)
-            ' The loop ends only once Downloader_ProgressChanged sets _DownloaderResult, either to
-            ' "OK" at 100 percent or to an exception message. A cancel request is checked every
-            ' 500 ms while waiting.
+            ' The loop ends once _DownloaderResult is set: "OK" at 100 percent or at the end of the
+            ' transfer, or an error message. A cancel request is checked every 500 ms while waiting.
             Do
                 If Me.bkDownloadWorker.CancellationPending = True Then
                     Me._Result = eDownloadResult.Cancel
@@ -193,6 +193,14 @@ Public NotInheritable Class wf_DownloadFile
             ' in bkWorker_DoWork and becomes ErrorMessage.
             Me._DownloaderResult = ex.Message
         End Try
+    End Sub
+    ''' <summary>Ends the wait when the transfer ends, also when the server sends no length.</summary>
+    Private Sub Downloader_Completed(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs)
+        If e.Error IsNot Nothing Then
+            Me._DownloaderResult = e.Error.Message
+        ElseIf Me._DownloaderResult Is Nothing Then
+            Me._DownloaderResult = "OK"
+        End If
     End Sub
     ''' <summary>Raised when the number of bytes received changes.</summary>
     Public Event OnBytesReceivedChanged(ByVal ovBytesReceived As Double)

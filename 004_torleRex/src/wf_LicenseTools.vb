@@ -65,12 +65,12 @@ Friend Class wf_LicenseTools
             numVersion.Maximum = Integer.MaxValue
             numVersion.DecimalPlaces = 0
 
-            dtpExpirationDate.MinDate = Date.MinValue
-            dtpExpirationDate.MaxDate = Date.MaxValue
-            dtpLastUsageDate.MinDate = Date.MinValue
-            dtpLastUsageDate.MaxDate = Date.MaxValue
-            dtpSessionExpiration.MinDate = Date.MinValue
-            dtpSessionExpiration.MaxDate = Date.MaxValue
+            dtpExpirationDate.MinDate = DateTimePicker.MinimumDateTime
+            dtpExpirationDate.MaxDate = DateTimePicker.MaximumDateTime
+            dtpLastUsageDate.MinDate = DateTimePicker.MinimumDateTime
+            dtpLastUsageDate.MaxDate = DateTimePicker.MaximumDateTime
+            dtpSessionExpiration.MinDate = DateTimePicker.MinimumDateTime
+            dtpSessionExpiration.MaxDate = DateTimePicker.MaximumDateTime
 
         Catch ex As Exception
             MessageBox.Show(ex.Message + Environment.NewLine + ex.StackTrace, My.Application.Info.CompanyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

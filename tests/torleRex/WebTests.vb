@@ -1,0 +1,69 @@
+Imports System.Net
+Imports torleRex
+
+Public Class WebTests
+    Implements IDisposable
+
+    Private ReadOnly _Site As WebSite.obj_WebSite = StartSite()
+    Private ReadOnly _Folder As New DirectoryInfo(Path.Combine(Path.GetTempPath(), "web_" & Guid.NewGuid.ToString("N")))
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Site.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub HelperFetchesAServedFileAndAnswersFileNotFoundForAMissingOne()
+        Assert.Equal(lib_Web.eDownloadResult.Success, lib_Web.DownloadFile("http://127.0.0.1:8765/news.html", _Folder, _Folder, New obj_Dictionary()))
+        Assert.Contains("Import help", File.ReadAllText(Path.Combine(_Folder.FullName, "news.html")))
+        Assert.Equal(lib_Web.eDownloadResult.FileNotFound, lib_Web.DownloadFile("http://127.0.0.1:8765/missing.html", _Folder, _Folder, New obj_Dictionary()))
+        Assert.Equal(lib_Web.eDownloadResult.FileNotFound, lib_Web.DownloadFile("http://127.0.0.1:8765/xpoints4rhinoimport/1/files/licenses/1234-abcd.xml", _Folder, _Folder, New obj_Dictionary()))
+    End Sub
+
+    <Fact>
+    Public Sub HelperEndsWhenTheServerSendsNoLengthOrFails()
+        Using lvServer As New HttpListener()
+            lvServer.Prefixes.Add("http://127.0.0.1:8766/")
+            lvServer.Start()
+            Dim lvServe As New Threading.Thread(
+                Sub()
+                    Try
+                        Do
+                            Dim lvContext As HttpListenerContext = lvServer.GetContext()
+                            Dim lvBytes As Byte() = Text.Encoding.ASCII.GetBytes("1,2,3")
+                            If lvContext.Request.HttpMethod = "HEAD" Then
+                                lvContext.Response.Close()
+                            ElseIf lvContext.Request.Url.AbsolutePath = "/chunked.txt" Then
+                                lvContext.Response.SendChunked = True
+                                lvContext.Response.OutputStream.Write(lvBytes, 0, lvBytes.Length)
+                                lvContext.Response.Close()
+                            Else
+                                lvContext.Response.StatusCode = 500
+                                lvContext.Response.Close()
+                            End If
+                        Loop
+                    Catch ex As Exception
+                    End Try
+                End Sub) With {.IsBackground = True}
+            lvServe.Start()
+
+            Assert.Equal(lib_Web.eDownloadResult.Success, lib_Web.DownloadFile("http://127.0.0.1:8766/chunked.txt", _Folder, _Folder, New obj_Dictionary()))
+            Assert.Equal("1,2,3", File.ReadAllText(Path.Combine(_Folder.FullName, "chunked.txt")))
+            Assert.Equal(lib_Web.eDownloadResult.DownloadFailed, lib_Web.DownloadFile("http://127.0.0.1:8766/broken.txt", _Folder, _Folder, New obj_Dictionary()))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub UpdateCheckReadsTheServedDescription()
+        Dim lvPlugIn = LoadCommon()
+        Dim lvUpdates As New obj_Updates(lvPlugIn.AppInfo, lvPlugIn.d)
+        Assert.Null(lvUpdates.CheckUpdates())
+        Assert.Equal(obj_Updates.eQueryResult.VersionUptodate Or obj_Updates.eQueryResult.SRAvailable, lvUpdates.QueryResult)
+        Assert.Equal("http://127.0.0.1:8765/xpoints4rhinoimport/1/files/xpoints4rhinoimport_sr1.zip", lvUpdates.LastSRRemoteFile)
+
+        Dim lvOther As New obj_AppInfo(New ApplicationServices.AssemblyInfo(GetType(obj_Updates).Assembly), lvPlugIn.AppInfo.RemoteServer, obj_AppInfo.eAppType.Unset)
+        lvUpdates = New obj_Updates(lvOther, lvPlugIn.d)
+        lvUpdates.CheckUpdates()
+        Assert.Equal(obj_Updates.eQueryResult.ServerFailure, lvUpdates.QueryResult)
+    End Sub
+
+End Class
