@@ -629,7 +629,7 @@ Rejected:
 
             ' The local name is the last segment of the remote Uri, placed in the given folder.
             Dim iv_LocalFile As New IO.FileInfo(ivLocalFolder.FullName & "\" & ivRemoteFile.Segments(ivRemoteFile.Segments.Length - 1))
-            Dim iv_ReturnValue As String = lib_IO.WriteTextFile(iv_FileData, iv_LocalFile)
+            Dim iv_ReturnValue As String = lib_IO.WriteTextFile(iv_FileData, iv_LocalFile.FullName, False, System.Text.Encoding.Default)
             If iv_ReturnValue IsNot Nothing Then
                 ' Raising the write error sends it to the same message return as every other
                 ' failure.
@@ -744,7 +744,7 @@ Rejected:
             Dim iv_stream As New IO.StreamReader(iv_FTPW.GetResponse.GetResponseStream)
 
             Dim iv_response As String = iv_stream.ReadToEnd
-            ' An empty listing returns Nothing, the same value as success.
+            ' The listing is returned; an empty one returns Nothing.
             If String.IsNullOrWhiteSpace(iv_response) Then
                 Exit Function
             End If
@@ -779,7 +779,7 @@ Rejected:
             iv_stream.Close()
 
 
-            Return (Nothing)
+            Return (iv_response)
         Catch ex As Exception
             Return (ex.Message)
         End Try
