@@ -187,14 +187,12 @@ Public NotInheritable Class obj_SampleList
                 ' one, sets item to Nothing and returns False.
                 If lVersion.Major = cSupportedVersion Then
 
-                    Dim lCount As Integer = 1
                     lPos = 0
                     Do
                         ' Reads the obj_Sample elements ToXML writes, in order; GetElement moves
                         ' lPos past each one.
                         lTMP = torleRex.lib_XML.GetElement(lPos, "obj_Sample", ivXMLContent)
                         If lTMP Is Nothing Then Exit Do
-                        lCount += 1
 
                         Dim lObject As obj_Sample = Nothing
                         If obj_Sample.ParseXML(lTMP, lObject) Then
