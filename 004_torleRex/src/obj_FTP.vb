@@ -579,7 +579,7 @@ Rejected:
             If iv_Remote.StartsWith("/") Then
                 iv_Remote = iv_Remote.Substring(1, iv_Remote.Length - 1)
             End If
-            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create(_FTPHost & iv_Remote)
+            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create((New UriBuilder(_FTPHost & iv_Remote) With {.Port = _Port}).Uri)
             iv_FTPW.Credentials = New Net.NetworkCredential(_User, _Password)
             iv_FTPW.Method = Net.WebRequestMethods.Ftp.UploadFile
             ' FtpWebRequest.Timeout is also in milliseconds, so the stored value passes straight
@@ -615,7 +615,7 @@ Rejected:
             If iv_Remote.StartsWith("/") Then
                 iv_Remote = iv_Remote.Substring(1, iv_Remote.Length - 1)
             End If
-            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create(_FTPHost & iv_Remote)
+            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create((New UriBuilder(_FTPHost & iv_Remote) With {.Port = _Port}).Uri)
             iv_FTPW.Credentials = New Net.NetworkCredential(_User, _Password)
             iv_FTPW.Method = Net.WebRequestMethods.Ftp.DownloadFile
             iv_FTPW.Timeout = _Timeout
@@ -623,20 +623,15 @@ Rejected:
             Dim iv_FTPResponse As Net.FtpWebResponse = iv_FTPW.GetResponse()
             Dim iv_Stream As IO.Stream = iv_FTPResponse.GetResponseStream()
 
-            ' Write the file.
-            Dim iv_StreamR As New IO.StreamReader(iv_Stream)
-            Dim iv_FileData As String = iv_StreamR.ReadToEnd
+            ' Write the file as the bytes received.
+            Dim iv_FileData As New IO.MemoryStream
+            iv_Stream.CopyTo(iv_FileData)
 
             ' The local name is the last segment of the remote Uri, placed in the given folder.
             Dim iv_LocalFile As New IO.FileInfo(ivLocalFolder.FullName & "\" & ivRemoteFile.Segments(ivRemoteFile.Segments.Length - 1))
-            Dim iv_ReturnValue As String = lib_IO.WriteTextFile(iv_FileData, iv_LocalFile.FullName, False, System.Text.Encoding.Default)
-            If iv_ReturnValue IsNot Nothing Then
-                ' Raising the write error sends it to the same message return as every other
-                ' failure.
-                Throw New Exception(iv_ReturnValue)
-            End If
+            IO.File.WriteAllBytes(iv_LocalFile.FullName, iv_FileData.ToArray)
 
-            iv_StreamR.Close()
+            iv_Stream.Close()
             iv_FTPResponse.Close()
 
             Return (Nothing)
@@ -659,7 +654,7 @@ Rejected:
             If iv_Remote.StartsWith("/") Then
                 iv_Remote = iv_Remote.Substring(1, iv_Remote.Length - 1)
             End If
-            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create(_FTPHost & iv_Remote)
+            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create((New UriBuilder(_FTPHost & iv_Remote) With {.Port = _Port}).Uri)
             iv_FTPW.Credentials = New Net.NetworkCredential(_User, _Password)
             iv_FTPW.Method = Net.WebRequestMethods.Ftp.DeleteFile
             iv_FTPW.Timeout = _Timeout
@@ -698,7 +693,7 @@ Rejected:
 
             ' The old name is appended as given, without the leading-slash removal used by the
             ' Uri-based methods.
-            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create(_FTPHost & ivRemoteOldFile)
+            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create((New UriBuilder(_FTPHost & ivRemoteOldFile) With {.Port = _Port}).Uri)
             iv_FTPW.Credentials = New Net.NetworkCredential(_User, _Password)
             iv_FTPW.Method = Net.WebRequestMethods.Ftp.Rename
 
@@ -732,7 +727,7 @@ Rejected:
                 Me._FTPHost = "ftp://" & Me._FTPHost
             End If
 
-            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create(_FTPHost)
+            Dim iv_FTPW As Net.FtpWebRequest = System.Net.WebRequest.Create((New UriBuilder(_FTPHost) With {.Port = _Port}).Uri)
             iv_FTPW.Credentials = New Net.NetworkCredential(_User, _Password)
             iv_FTPW.Method = Net.WebRequestMethods.Ftp.ListDirectory
 

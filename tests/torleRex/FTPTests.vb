@@ -5,20 +5,21 @@ Imports torleRex
 ''' </summary>
 Public Class FTPTests
 
-    Private ReadOnly _FTP As New obj_FTP("127.0.0.1:2121", "ftptest", "ftptest")
+    Private ReadOnly _FTP As New obj_FTP("127.0.0.1", "ftptest", "ftptest") With {.Port = 2121}
     Private ReadOnly _Folder As DirectoryInfo = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ftp_" & Guid.NewGuid.ToString("N")))
 
     <Fact>
-    Public Sub UploadListDownloadRenameAndDelete()
-        Dim lvName As String = _Folder.Name & ".txt"
-        Dim lvLocal As New FileInfo(Path.Combine(_Folder.FullName, "up.txt"))
-        File.WriteAllText(lvLocal.FullName, "X1 Y2 Z3")
+    Public Sub UploadListDownloadRenameAndDeleteOnItsPort()
+        Dim lvName As String = _Folder.Name & ".bin"
+        Dim lvLocal As New FileInfo(Path.Combine(_Folder.FullName, "up.bin"))
+        Dim lvBytes As Byte() = Enumerable.Range(0, 256).Select(Function(lvi) CByte(lvi)).ToArray()
+        File.WriteAllBytes(lvLocal.FullName, lvBytes)
 
         Assert.Null(_FTP.UploadFile(lvLocal, New Uri("ftp://127.0.0.1/" & lvName)))
         Assert.Contains(lvName, _FTP.PathList())
         Assert.Null(_FTP.DownloadFile(_Folder, New Uri("ftp://127.0.0.1/" & lvName)))
         Assert.Null(_FTP.DownloadFile(_Folder, New Uri("ftp://127.0.0.1/" & lvName)))
-        Assert.Equal("X1 Y2 Z3", File.ReadAllText(Path.Combine(_Folder.FullName, lvName)))
+        Assert.Equal(lvBytes, File.ReadAllBytes(Path.Combine(_Folder.FullName, lvName)))
 
         Assert.Null(_FTP.RenameFile(lvName, "renamed_" & lvName))
         Assert.NotNull(_FTP.DownloadFile(_Folder, New Uri("ftp://127.0.0.1/" & lvName)))
