@@ -40,8 +40,8 @@ SetAsInvalid:
 	End Sub
 
 	''' <summary>
-	''' Copies only the location fields of the source's connection type, and User and Password only
-	''' for Server authentication; the authentication type itself keeps the InitializeMe value.
+	''' Copies only the location fields of the source's connection type, the authentication type, and
+	''' User and Password only for Server authentication.
 	''' </summary>
 	Public Sub New(ByVal item As obj_Database)
 
@@ -65,6 +65,7 @@ SetAsInvalid:
 				_Database = item.Database
 			End If
 			_Table = item.Table
+			_AuthenticationType = item.AuthenticationType
 			If item.AuthenticationType = eDBAuthenticationType.Server Then
 				_User = item.User
 				_Password = item.Password
@@ -947,7 +948,7 @@ IsDifferent:
 	End Function
 
 	''' <summary>
-	''' Uses _ConString as last built by ConnectionString; it is not rebuilt here. The values are
+	''' Builds _ConString through ConnectionString before connecting. The values are
 	''' inserted by position, so the PROJECTS columns must be in the order SERIAL, PROJECT, SIZE,
 	''' FOOT, FRAME, PROGRAM, VERSION.
 	''' </summary>
@@ -955,6 +956,10 @@ IsDifferent:
 
 		Try
 
+			'Calculate connection string
+			Dim oneErrDescription As String = Nothing
+			ConnectionString(oneErrDescription)
+			If oneErrDescription IsNot Nothing Then Throw New Exception(oneErrDescription)
 			'Si connette
 			_ConObj = New SqlConnection(_ConString)
 			_ConObj.Open() 'Apro la connessione
@@ -998,6 +1003,10 @@ IsDifferent:
 
 			iovSerial = ""
 
+			'Calculate connection string
+			Dim oneErrDescription As String = Nothing
+			ConnectionString(oneErrDescription)
+			If oneErrDescription IsNot Nothing Then Throw New Exception(oneErrDescription)
 			_ConObj = New SqlConnection(_ConString)
 			_ConObj.Open()
 
@@ -1045,6 +1054,10 @@ IsDifferent:
 
 			iovProgram = ""
 
+			'Calculate connection string
+			Dim oneErrDescription As String = Nothing
+			ConnectionString(oneErrDescription)
+			If oneErrDescription IsNot Nothing Then Throw New Exception(oneErrDescription)
 			_ConObj = New SqlConnection(_ConString)
 			_ConObj.Open()
 
@@ -1087,6 +1100,10 @@ IsDifferent:
 
 		Try
 
+			'Calculate connection string
+			Dim oneErrDescription As String = Nothing
+			ConnectionString(oneErrDescription)
+			If oneErrDescription IsNot Nothing Then Throw New Exception(oneErrDescription)
 			'Si connette
 			_ConObj = New SqlConnection(_ConString)
 			_ConObj.Open() 'Apro la connessione
@@ -1157,10 +1174,12 @@ IsDifferent:
 					' ToXML writes DatabaseServer between tags without escaping, so an angle
 					' bracket would break the element on reading back.
 					If _DatabaseServer.IndexOf("<") >= 0 OrElse _DatabaseServer.IndexOf(">") >= 0 Then GoTo IsNotValid
-					If String.IsNullOrWhiteSpace(_User) Then GoTo IsNotValid
-					If _User.IndexOf("<") >= 0 OrElse _User.IndexOf(">") >= 0 Then GoTo IsNotValid
-					If String.IsNullOrWhiteSpace(_Password) Then GoTo IsNotValid
-					If _Password.IndexOf("<") >= 0 OrElse _Password.IndexOf(">") >= 0 Then GoTo IsNotValid
+					If _AuthenticationType <> eDBAuthenticationType.Windows Then
+						If String.IsNullOrWhiteSpace(_User) Then GoTo IsNotValid
+						If _User.IndexOf("<") >= 0 OrElse _User.IndexOf(">") >= 0 Then GoTo IsNotValid
+						If String.IsNullOrWhiteSpace(_Password) Then GoTo IsNotValid
+						If _Password.IndexOf("<") >= 0 OrElse _Password.IndexOf(">") >= 0 Then GoTo IsNotValid
+					End If
 
 				End If
 

@@ -34,8 +34,23 @@ Public Class DatabaseTests
         Assert.Equal("Data Source=(LocalDB)\MSSQLLocalDB;AttachDbFilename='" & lvFile.FullName & "';Integrated Security=True;Connect Timeout=30", ConnectionString(lvDatabase))
         lvDatabase = New obj_Database("db.example") With {.Database = "Lasts"}
         Assert.Equal("Server = db.example; Database=Lasts;Integrated Security=True;Connect Timeout=30", ConnectionString(lvDatabase))
+        Assert.True(lvDatabase.IsValid())
+        Assert.Equal("Server = db.example; Database=Lasts;Integrated Security=True;Connect Timeout=30", ConnectionString(New obj_Database(lvDatabase)))
         lvDatabase.ConnectionType = obj_Database.eDBConnectionType.Unset
         Assert.Equal("ConnectionType=Unset", ConnectionString(lvDatabase))
+    End Sub
+
+    <Fact>
+    Public Sub XQueriesBuildTheConnectionStringBeforeConnecting()
+        ' A file connection goes through LocalDB, which Mono refuses at once, so the connection
+        ' string's Connect Timeout of 30 s is never waited out.
+        Dim lvFile As New FileInfo(Path.GetTempFileName())
+        Dim lvText As String = Nothing
+        Assert.All({New obj_Database(lvFile).XQuerySerial("P", "8", "L", "F", lvText),
+                    New obj_Database(lvFile).XQueryProgram("P", "8", "L", "F", lvText),
+                    New obj_Database(lvFile).XAddEntry("S", "P", "8", "L", "F", "G", "1"),
+                    New obj_Database(lvFile).XUpdateEntry("S", "P", "8", "L", "F", "G", "1")},
+                   Sub(lvAnswer) Assert.Equal("LocalDB is not supported on this platform.", lvAnswer))
     End Sub
 
 End Class
