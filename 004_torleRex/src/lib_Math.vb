@@ -304,15 +304,15 @@ Public NotInheritable Class lib_Math
     End Function
 
     ''' <summary>
-    ''' Counts the digits after "." in the shortest invariant text: 0.25 gives 2 and 3 gives 0. Text
-    ''' in exponent form has no "." and gives 0. The result is -1 only when formatting throws.
+    ''' Counts the digits after "." in the shortest plain invariant text, never in exponent form: 0.25
+    ''' gives 2, 3 gives 0 and 1E-05 gives 5. The result is -1 only when formatting throws.
     ''' </summary>
     Public Shared Function NrOfDecimalPoints(ivDouble As Double) As Integer
         Dim lvDecimal() As String = Nothing
         Dim lovCultureInfo As CultureInfo
         Try
             lovCultureInfo = CultureInfo.InvariantCulture
-            lvDecimal = ivDouble.ToString(lovCultureInfo).Split(lovCultureInfo.NumberFormat.NumberDecimalSeparator)
+            lvDecimal = ivDouble.ToString("0." & New String("#"c, 340), lovCultureInfo).Split(lovCultureInfo.NumberFormat.NumberDecimalSeparator)
             If lvDecimal Is Nothing OrElse lvDecimal.Length <> 2 Then
                 Return 0
             Else

@@ -42,6 +42,8 @@ Public Class HelperTests
         Assert.Equal(lib_Math.eToleranceResult.OnTolerance, lib_Math.IsOnTolerance(10.04, 10.46, 0.5))
         Assert.Equal(lib_Math.eToleranceResult.Higher, lib_Math.IsOnTolerance(11, 10, 0.5))
         Assert.Equal(lib_Math.eToleranceResult.Lower, lib_Math.IsOnTolerance(10, 11, 0.5))
+        Assert.Equal(5, lib_Math.NrOfDecimalPoints(0.00001))
+        Assert.Equal(lib_Math.eToleranceResult.Lower, lib_Math.IsOnTolerance(1.2, 1.4, 0.00001))
         Dim lvDate As Date
         Assert.True(lib_Math.DateTryParse(lib_Math.FormatDate(New Date(2026, 12, 15, 1, 2, 3, DateTimeKind.Utc)), lvDate))
         Assert.Equal(New Date(2026, 12, 15, 1, 2, 3), lvDate.ToUniversalTime)
