@@ -91,19 +91,11 @@ Public Class xPoints4RhinoPlugin
             Dim IOPoints As New cp_IOPoints
             IOPoints.File = New System.IO.FileInfo(filename)
 
-            Dim DocObjectEnumSettings = New DocObjects.ObjectEnumeratorSettings With {.ObjectTypeFilter = DocObjects.ObjectType.Point Or DocObjects.ObjectType.PointSet Or DocObjects.ObjectType.Curve Or DocObjects.ObjectType.Surface Or DocObjects.ObjectType.Brep Or DocObjects.ObjectType.Mesh Or DocObjects.ObjectType.TextDot Or DocObjects.ObjectType.SubD Or DocObjects.ObjectType.Extrusion, .SelectedObjectsFilter = True}
+            ' Selected-only export takes the selected objects, any other export every object once.
+            Dim DocObjectEnumSettings = New DocObjects.ObjectEnumeratorSettings With {.ObjectTypeFilter = DocObjects.ObjectType.Point Or DocObjects.ObjectType.PointSet Or DocObjects.ObjectType.Curve Or DocObjects.ObjectType.Surface Or DocObjects.ObjectType.Brep Or DocObjects.ObjectType.Mesh Or DocObjects.ObjectType.TextDot Or DocObjects.ObjectType.SubD Or DocObjects.ObjectType.Extrusion, .SelectedObjectsFilter = options.WriteSelectedObjectsOnly}
             For Each p As DocObjects.RhinoObject In RhinoDoc.ActiveDoc.Objects.GetObjectList(DocObjectEnumSettings)
                 IOPoints.Objects.Add(p)
             Next
-
-            ' Without selected-only export, a second pass without the selection filter adds its
-            ' objects too.
-            If Not options.WriteSelectedObjectsOnly Then
-                DocObjectEnumSettings = New DocObjects.ObjectEnumeratorSettings With {.ObjectTypeFilter = DocObjects.ObjectType.Point Or DocObjects.ObjectType.PointSet Or DocObjects.ObjectType.Curve Or DocObjects.ObjectType.Surface Or DocObjects.ObjectType.Brep Or DocObjects.ObjectType.Mesh Or DocObjects.ObjectType.TextDot Or DocObjects.ObjectType.SubD Or DocObjects.ObjectType.Extrusion, .SelectedObjectsFilter = False}
-                For Each p As DocObjects.RhinoObject In RhinoDoc.ActiveDoc.Objects.GetObjectList(DocObjectEnumSettings)
-                    IOPoints.Objects.Add(p)
-                Next
-            End If
 
             Dim msg = go_ExportPoints.go_ExportPoints_FilterObjects(IOPoints)
             ' The filter returns Nothing on success; any other text is its error, which is echoed
