@@ -1364,8 +1364,8 @@ Public Class cp_IOPoints : Implements IDisposable
     End Function
 
     ''' <summary>
-    ''' Returns 21 tokens in a fixed order: [I], [J], [K]; then α, β, γ bare and with the R and D
-    ''' suffixes; then ψ, θ, φ in the same way.
+    ''' Returns 42 tokens in a fixed order: [I], [J], [K]; then α, β, γ bare and with the R and D
+    ''' suffixes; then ψ, θ, φ in the same way; then these 21 in their "[!name]" form.
     ''' </summary>
     Public Shared Function FlagsNormals() As List(Of String)
         Dim returnValue As List(Of String) = New List(Of String)
@@ -1399,17 +1399,22 @@ Public Class cp_IOPoints : Implements IDisposable
         returnValue.Add("[θD]")
         returnValue.Add("[φD]")
 
+        For Each lvFlag As String In returnValue.ToArray()
+            returnValue.Add(lvFlag.Replace("[", "[!"))
+        Next
+
         Return returnValue
     End Function
 
     ''' <summary>
-    ''' Returns two tokens, [D] and [T].
+    ''' Returns three tokens, [D], [T] and [!D].
     ''' </summary>
     Public Shared Function FlagsThickness() As List(Of String)
         Dim returnValue As List(Of String) = New List(Of String)
 
         returnValue.Add("[D]")
         returnValue.Add("[T]")
+        returnValue.Add("[!D]")
 
         Return returnValue
     End Function

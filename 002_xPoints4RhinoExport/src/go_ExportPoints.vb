@@ -332,7 +332,7 @@ ReturnFalse:
                             ' Thickness is measured only where a valid normal plane was found. It
                             ' is the distance between that plane's origin and the origin of the
                             ' plane found on the thickness objects.
-                            Dim xPlaneVectors As Plane = GetPlaneAt(xPlaneOnObject.Origin, xNormal, xList_GeometryBase_Thickness, xExLine_Thickness, xMinDeltaAngle, Nothing)
+                            Dim xPlaneVectors As Plane = GetThicknessPlaneAt(xPlaneOnObject.Origin, xNormal, xList_GeometryBase_Thickness, xExLine_Thickness, xMinDeltaAngle)
                             If xPlaneVectors.IsValid Then
                                 xObjThickness = xPlaneOnObject.Origin.DistanceTo(xPlaneVectors.Origin)
                             Else
@@ -381,7 +381,7 @@ ReturnFalse:
                         '//////// THICKNESS
                         If xPlaneOnObject.IsValid Then
                             If xList_GeometryBase_Thickness.Count > 0 OrElse xExLine_Thickness.Count > 0 Then
-                                Dim xPlaneVectors As Plane = GetPlaneAt(xPlaneOnObject.Origin, xNormal, xList_GeometryBase_Thickness, xExLine_Thickness, xMinDeltaAngle, Nothing)
+                                Dim xPlaneVectors As Plane = GetThicknessPlaneAt(xPlaneOnObject.Origin, xNormal, xList_GeometryBase_Thickness, xExLine_Thickness, xMinDeltaAngle)
                                 If xPlaneVectors.IsValid Then
                                     xObjThickness = xPlaneOnObject.Origin.DistanceTo(xPlaneVectors.Origin)
                                 Else
@@ -505,7 +505,7 @@ ReturnFalse:
                             '//////// THICKNESS
                             If xPlaneOnObject.IsValid Then
                                 If xList_GeometryBase_Thickness.Count > 0 OrElse xExLine_Thickness.Count > 0 Then
-                                    Dim xPlaneVectors As Plane = GetPlaneAt(xPlaneOnObject.Origin, xNormal, xList_GeometryBase_Thickness, xExLine_Thickness, xMinDeltaAngle, Nothing)
+                                    Dim xPlaneVectors As Plane = GetThicknessPlaneAt(xPlaneOnObject.Origin, xNormal, xList_GeometryBase_Thickness, xExLine_Thickness, xMinDeltaAngle)
                                     If xPlaneVectors.IsValid Then
                                         xObjThickness = xPlaneOnObject.Origin.DistanceTo(xPlaneVectors.Origin)
                                     Else
@@ -555,7 +555,7 @@ ReturnFalse:
                         xExtrusion = lib_Cast.Extrusion(xList_GeometryBase(xI))
                         xBreps.Add(xExtrusion.ToBrep)
                     ElseIf xList_GeometryBase(xI).ObjectType = Rhino.DocObjects.ObjectType.SubD Then
-                        xBrep = lib_Cast.SubD(ivCP.NormalObjs(xI)).ToBrep(Rhino.Geometry.SubDToBrepOptions.Default)
+                        xBrep = lib_Cast.SubD(xList_GeometryBase(xI)).ToBrep(Rhino.Geometry.SubDToBrepOptions.Default)
                         xBreps.Add(xBrep)
                     ElseIf xList_GeometryBase(xI).ObjectType = Rhino.DocObjects.ObjectType.Mesh Then
                         xMesh = lib_Cast.Mesh(xList_GeometryBase(xI))
@@ -730,7 +730,6 @@ ReturnFalse:
                 ' Translation was applied in model units above. It is scaled here only so that
                 ' [XT], [YT] and [ZT] are reported in output units.
                 ivCP.Transladation.Transform(xMatrix_Scale)
-                ivCP.Rotation3D.Transform(xMatrix_Scale)
             End If
             '//////// Scale WorldModel
 
@@ -822,9 +821,9 @@ ReturnFalse:
             '//////////////////////////////
             '//////// ROTATE ON NORMAL
             xrot_CombinePlane = Rhino.Geometry.Plane.WorldXY
-            Dim xrot_Tx As Rhino.Geometry.Transform = Rhino.Geometry.Transform.Rotation(ivCP.Rotation3D.Z, Rhino.Geometry.Vector3d.ZAxis, Point3d.Origin)
-            xola_Translation = Rhino.Geometry.Transform.Rotation(ivCP.Rotation3D.Y, Rhino.Geometry.Vector3d.YAxis, Point3d.Origin)
-            xrot_Translation = Rhino.Geometry.Transform.Rotation(ivCP.Rotation3D.X, Rhino.Geometry.Vector3d.XAxis, Point3d.Origin)
+            Dim xrot_Tx As Rhino.Geometry.Transform = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.Z), Rhino.Geometry.Vector3d.ZAxis, Point3d.Origin)
+            xola_Translation = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.Y), Rhino.Geometry.Vector3d.YAxis, Point3d.Origin)
+            xrot_Translation = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.X), Rhino.Geometry.Vector3d.XAxis, Point3d.Origin)
             ' Transforms compose right to left, so X is applied first, then Y, then Z, matching
             ' the order used per point.
             Dim xtx As Rhino.Geometry.Transform = xrot_Tx * xola_Translation * xrot_Translation
@@ -1308,12 +1307,8 @@ ReturnError:
                     ElseIf xIf_Expression = "C" Then
                         xThis_value = _CoordinateIndex + 1
                     End If
-                ElseIf xIf_Expression = "XMIN" OrElse
-                       xIf_Expression = "YMIN" OrElse
-                       xIf_Expression = "ZMIN" OrElse
-                       xIf_Expression = "XMAX" OrElse
-                       xIf_Expression = "YMAX" OrElse
-                       xIf_Expression = "ZMAX" Then
+                Else
+                    ' The bounding-box, translation and rotation names compare as numbers.
 
                     xCompare_value = Convert.ToDouble(xIf_V1)
 
@@ -1669,9 +1664,8 @@ intructionOk:
                 If xImportantIndex < 0 Then Exit Do
                 xFind = xImportant.Substring(xImportantIndex)
                 xImportantEnd = xFind.IndexOf("]")
-                ' The search resumes past the closing bracket so the same token is not found
-                ' again.
-                xImportantIndexOld = xImportantIndex + xImportantEnd + 2
+                ' The search resumes past the "[$" so the same token is not found again.
+                xImportantIndexOld = xImportantIndex + "[$".Length
 
                 If xImportantEnd > 0 Then
                     Dim xFindInst As String = xFind.Substring(0, xImportantEnd + "]".Length)
@@ -1856,6 +1850,19 @@ ReturnError:
         End Try
 ReturnError:
         GetPlaneAt = Plane.Unset
+    End Function
+
+    ''' <summary>
+    ''' Returns the plane on the thickness objects at a point. A thickness line with an end at the
+    ''' point gives a plane at its other end, so the line's length is the thickness; otherwise
+    ''' GetPlaneAt finds the plane. Only the plane's origin counts.
+    ''' </summary>
+    Private Function GetThicknessPlaneAt(ivLocation As Point3d, ivTangent As Vector3d, ivObjs3d As List(Of GeometryBase), ivLines As List(Of exLine), ivTolerance As Double) As Plane
+        For Each xLine As exLine In ivLines
+            If xLine.Line.From.DistanceTo(ivLocation) <= ivTolerance Then Return New Plane(xLine.Line.To, Vector3d.ZAxis)
+            If xLine.Line.To.DistanceTo(ivLocation) <= ivTolerance Then Return New Plane(xLine.Line.From, Vector3d.ZAxis)
+        Next
+        Return GetPlaneAt(ivLocation, ivTangent, ivObjs3d, ivLines, ivTolerance, Nothing)
     End Function
 
     ''' <summary>

@@ -109,6 +109,12 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub NumberTokensAtTheLineEndAndSideBySideAreFormatted()
+        RhinoDoc.ActiveDoc.Objects.Add(New Point(New Point3d(1, 2, 3)))
+        Assert.Equal({"F2.500", "1.0002.000;"}, ExportBody({"F[$2.5]", "[$1][$2];"}))
+    End Sub
+
+    <Fact>
     Public Sub CountersNumberTheLinesObjectsAndCoordinatesAndUniformKeepsAPolylinesVertices()
         RhinoDoc.ActiveDoc.Objects.Add(New Point(New Point3d(1, 2, 3)))
         AddPolyline(New Point3d(0, 0, 0), New Point3d(100, 0, 0), New Point3d(100, 50, 0))
@@ -144,6 +150,17 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub TranslationAndRotationNamesCompareInConditionsAndKeepTheirDegreesInInches()
+        RhinoDoc.ActiveDoc.Objects.Add(New Point(New Point3d(1, 2, 3)))
+        Assert.Equal({"10.000 0.000 -1.000 0.000", "turned"},
+                     ExportBody({"IF[XT>5][XT] [IT] [JT] [KT]", "IF[XT<5]short", "IF[JT<-0.5]turned"}, Sub(lvCP)
+                                                                                                            lvCP.Transladation = New XYZ(254, 0, 0)
+                                                                                                            lvCP.Rotation3D = New XYZ(90, 0, 0)
+                                                                                                            lvCP.UnitsCoordinates = UnitSystem.Inches
+                                                                                                        End Sub))
+    End Sub
+
+    <Fact>
     Public Sub BlueVectorLinesOnTheNormalsLayerGiveTheNormalAndItsAngles()
         Dim lvNormals As Integer = RhinoDoc.ActiveDoc.Layers.Add(New Layer With {.Name = "Normals", .Color = Drawing.Color.Blue})
         AddPolyline(New Point3d(0, 0, 0), New Point3d(10, 0, 0))
@@ -151,6 +168,27 @@ Public Class ExportTests
         RhinoDoc.ActiveDoc.Objects.AddLine(New Line(New Point3d(10, 0, 0), New Point3d(10, -1, 1)), New ObjectAttributes With {.LayerIndex = lvNormals})
         Assert.Equal({"0.000 0.000 -0.707 0.707 -90.000 45.000 90.000 0.000 0.000 0.785", "10.000 0.000 -0.707 0.707 -90.000 45.000 90.000 0.000 0.000 0.785"},
                      ExportBody({"[X] [I] [J] [K] [αD] [βD] [γD] [ψR] [θR] [φR]"}))
+    End Sub
+
+    <Fact>
+    Public Sub NormalAndThicknessAskedForOnlyAsRepeatSuppressedTokensAreExported()
+        Dim lvNormals As Integer = RhinoDoc.ActiveDoc.Layers.Add(New Layer With {.Name = "Normals", .Color = Drawing.Color.Blue})
+        Dim lvThickness As Integer = RhinoDoc.ActiveDoc.Layers.Add(New Layer With {.Name = "Thickness"})
+        RhinoDoc.ActiveDoc.Objects.Add(New Point(New Point3d(0, 0, 0)))
+        RhinoDoc.ActiveDoc.Objects.AddLine(New Line(New Point3d(0, 0, 0), New Point3d(0, -1, 1)), New ObjectAttributes With {.LayerIndex = lvNormals})
+        RhinoDoc.ActiveDoc.Objects.AddLine(New Line(New Point3d(0, 0, 0), New Point3d(0, 1, -1)), New ObjectAttributes With {.LayerIndex = lvThickness})
+        Assert.Equal({"0.000 0.000 -0.707 0.707 1.414"}, ExportBody({"[X] [!I] [!J] [!K] [!D]"}))
+    End Sub
+
+    <Fact>
+    Public Sub ThicknessLinesOfAnImportedFileExportTheirLengths()
+        File.WriteAllText(_File, "0,0,0,0,1,0,2" & vbLf & "10,0,0,0,1,0,3" & vbLf & "20,0,0,0,1,0,1" & vbLf)
+        Using lvCP As New cp_IOPoints()
+            lvCP.File = New FileInfo(_File)
+            lvCP.ColumnValues = New List(Of Integer) From {1, 2, 3, 4, 5, 6, 7}
+            Assert.Null(xPoints4Rhino_Import.go_ImportPoints.go_Import3DPoints(lvCP))
+        End Using
+        Assert.Equal({"0.000 1.000 2.000", "10.000 1.000 3.000", "20.000 1.000 1.000"}, ExportBody({"[X] [J] [D]"}))
     End Sub
 
     <Fact>
