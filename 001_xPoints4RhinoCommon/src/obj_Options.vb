@@ -88,7 +88,7 @@ Public NotInheritable Class obj_Options
         row.Description = ls_val
         row.Extensions = New List(Of String)
         Dim lo_val As Object = My.Settings.Properties("obj_Options_Extensions").DefaultValue
-        Dim ls_ As String() = My.Settings.obj_Options_Extensions.Cast(Of String).ToArray
+        Dim ls_ As String() = torleRex.lib_Convert.ToStringCollection(CStr(lo_val)).Cast(Of String).ToArray
         For i As Integer = 0 To ls_.Length - 1
             row.Extensions.Add(ls_(i))
         Next

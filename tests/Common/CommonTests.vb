@@ -1,5 +1,7 @@
 Imports System.Collections.Specialized
 Imports Rhino
+Imports Rhino.FileIO
+Imports Rhino.PlugIns
 Imports lanbeRex
 Imports xPoints4Rhino_Common
 
@@ -84,6 +86,17 @@ Public Class CommonTests
 
         lvRead.Extensions.Clear()
         Assert.False(lvRead.IsValid())
+        xPoints4Rhino_Common.My.MySettings.Default.Reset()
+    End Sub
+
+    <Fact>
+    Public Sub EmptySavedExtensionsFallBackToTheDefaultOnes()
+        Dim lvOptions As New obj_Options() With {.Extensions = New List(Of String)}
+        lvOptions.Save()
+        Dim lvPlugIn As New xPoints4Rhino_Import.xPoints4RhinoPlugin()
+        Dim lvError As String = Nothing
+        Assert.Equal(LoadReturnCode.Success, lvPlugIn.Load(lvError))
+        Assert.Equal({"ASCII XYZ Files (*.xyz; *.pts; *.txt)"}, lvPlugIn.GetFileTypes(New FileReadOptions()).Descriptions)
         xPoints4Rhino_Common.My.MySettings.Default.Reset()
     End Sub
 
