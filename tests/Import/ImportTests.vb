@@ -153,7 +153,11 @@ Public Class ImportTests
 
     <Fact>
     Public Sub DirectionsAddMarkersAndThicknessLinesOnSubLayers()
-        Assert.Null(Import("0,0,0,1,0,0,2" & vbLf & "10,0,0,0,1,0,3" & vbLf, Sub(lvCP) lvCP.HairSize = 1))
+        Assert.Null(Import("0,0,0,1,0,0,2" & vbLf & "10,0,0,0,1,0,3" & vbLf,
+                           Sub(lvCP)
+                               lvCP.ColumnValues = New List(Of Integer) From {1, 2, 3, 4, 5, 6, 7}
+                               lvCP.HairSize = 1
+                           End Sub))
         Assert.Equal({"0 0 0|10 0 0"}, Curves())
         Assert.Equal({"0 0 0|1 0 0", "10 0 0|10 1 0"}, Curves("Default::Normals"))
         Assert.Equal({"0 0 0|-2 0 0", "10 0 0|10 -3 0"}, Curves("Default::Thickness"))
@@ -179,6 +183,29 @@ Public Class ImportTests
                                lvCP.AngleType = cp_IOPoints.eAngleType.Radians
                            End Sub))
         Assert.Equal({"0 0 0|0 -1 0", "0 0 0|1 0 0", "1 0 0|1 -1 0", "1 0 0|2 0 0"}, Curves("Default::Normals"))
+    End Sub
+
+    <Fact>
+    Public Sub DefaultSettingsReadTheSampleAndWhatTheExportWritesWithThem()
+        xPoints4Rhino_Common.My.MySettings.Default.Reset()
+        Using lvCP As New cp_IOPoints()
+            lvCP.File = New FileInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../example/sample.xyz"))
+            Assert.Null(go_ImportPoints.go_Import3DPoints(lvCP))
+        End Using
+        Assert.Equal({"1 2 0|4 2 0|4 6 0"}, Curves())
+
+        Using lvCP As New cp_IOPoints()
+            lvCP.File = New FileInfo(_File)
+            lvCP.Objects.AddRange(Objects())
+            Assert.Null(xPoints4Rhino_Export.go_ExportPoints.go_ExportPoints_FilterObjects(lvCP))
+        End Using
+        Assert.Equal({"1.000,2.000,0.000", "4.000,2.000,0.000", "4.000,6.000,0.000"}, File.ReadAllLines(_File))
+        RhinoDoc.ActiveDoc = New RhinoDoc()
+        Using lvCP As New cp_IOPoints()
+            lvCP.File = New FileInfo(_File)
+            Assert.Null(go_ImportPoints.go_Import3DPoints(lvCP))
+        End Using
+        Assert.Equal({"1 2 0|4 2 0|4 6 0"}, Curves())
     End Sub
 
     <Fact>
@@ -236,16 +263,16 @@ Public Class ImportTests
             lvForm.tbHeaderEnd.Text = "END"
             lvForm.tbExplicitValuesX.Text = "A"
             lvForm.tbLinesToIgnore.Lines = {";", "#"}
-            lvForm.numColumnValuesI.Value = 0
+            lvForm.numColumnValuesI.Value = 4
             lvForm.numTolerance.Value = 0.05D
             AnswerFileDialog(Sub() lvForm.tsmiTemplatesSaveAs.PerformClick(), lvTemplate)
             Assert.True(File.Exists(lvTemplate))
 
             lvForm.tsmiTemplatesDefaults.PerformClick()
-            Assert.Equal({"", "X", "4", "0.0010"}, {lvForm.tbHeaderEnd.Text, lvForm.tbExplicitValuesX.Text, lvForm.numColumnValuesI.Text, lvForm.numTolerance.Text})
+            Assert.Equal({"", "X", "0", "0.0010"}, {lvForm.tbHeaderEnd.Text, lvForm.tbExplicitValuesX.Text, lvForm.numColumnValuesI.Text, lvForm.numTolerance.Text})
 
             AnswerFileDialog(Sub() lvForm.tsmiTemplatesOpen.PerformClick(), lvTemplate)
-            Assert.Equal({"END", "A", "0", "0.0500"}, {lvForm.tbHeaderEnd.Text, lvForm.tbExplicitValuesX.Text, lvForm.numColumnValuesI.Text, lvForm.numTolerance.Text})
+            Assert.Equal({"END", "A", "4", "0.0500"}, {lvForm.tbHeaderEnd.Text, lvForm.tbExplicitValuesX.Text, lvForm.numColumnValuesI.Text, lvForm.numTolerance.Text})
             Assert.Equal(0.05, lvForm.Data.Tolerance, 6)
             Assert.Equal({";", "#"}, lvForm.Data.LinesToIgnore.Cast(Of String))
             lvForm.Close()

@@ -118,7 +118,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("<?xml version=""1.0"" encoding=""utf-16""?><ArrayOfString xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema""><string>&lt;Version&gt;1.0.0.0&lt;/Version&gt;&lt;Name&gt;Coordinates&lt;/Name&gt;&lt;Type&gt;Body&lt;/Type&gt;&lt;OnObjectStart&gt;&lt;/OnObjectStart&gt;&lt;OnCoordinate&gt;X[X] Y[Y] Z[Z]&lt;/OnCoordinate&gt;&lt;OnObjectEnd&gt;&lt;/OnObjectEnd&gt;</string></ArrayOfString>")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<?xml version=""1.0"" encoding=""utf-16""?><ArrayOfString xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema""><string>&lt;Version&gt;1.0.0.0&lt;/Version&gt;&lt;Name&gt;Coordinates&lt;/Name&gt;&lt;Type&gt;Body&lt;/Type&gt;&lt;OnObjectStart&gt;&lt;/OnObjectStart&gt;&lt;OnCoordinate&gt;[X],[Y],[Z]&lt;/OnCoordinate&gt;&lt;OnObjectEnd&gt;&lt;/OnObjectEnd&gt;</string></ArrayOfString>")>  _
         Public Property cp_IOPoints_Content() As Global.System.Collections.Specialized.StringCollection
             Get
                 Return CType(Me("cp_IOPoints_Content"),Global.System.Collections.Specialized.StringCollection)
@@ -202,7 +202,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("<?xml version=""1.0"" encoding=""utf-16""?><ArrayOfString xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema""><string>1</string><string>2</string><string>3</string><string>4</string><string>5</string><string>6</string><string>7</string></ArrayOfString>")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<?xml version=""1.0"" encoding=""utf-16""?><ArrayOfString xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema""><string>1</string><string>2</string><string>3</string><string>0</string><string>0</string><string>0</string><string>0</string></ArrayOfString>")>  _
         Public Property cp_IOPoints_ColumnValues() As Global.System.Collections.Specialized.StringCollection
             Get
                 Return CType(Me("cp_IOPoints_ColumnValues"),Global.System.Collections.Specialized.StringCollection)
