@@ -13,6 +13,12 @@ Public Class xPoints4RhinoPlugin
 
     Private Shared _instance As xPoints4RhinoPlugin
 
+    ''' <summary>
+    ''' The obj_PlugIn this plug-in made in OnLoad. MyPlugin is shared with the import plug-in,
+    ''' so each call from Rhino points it back here.
+    ''' </summary>
+    Private _PlugIn As obj_PlugIn
+
     Public Sub New()
         _instance = Me
     End Sub
@@ -44,6 +50,7 @@ Public Class xPoints4RhinoPlugin
             MyOptions = New obj_Options
 
             MyPlugin = New obj_PlugIn(Me, My.Application.Info)
+            _PlugIn = MyPlugin
 
             Return LoadReturnCode.Success
         Catch ex As Exception
@@ -64,6 +71,7 @@ Public Class xPoints4RhinoPlugin
     End Sub
 
     Protected Overrides Function AddFileTypes(options As FileWriteOptions) As FileTypeList
+        MyPlugin = _PlugIn
         Dim ExtensionList As New List(Of String)
         Dim Allowed As String = Nothing
 
@@ -79,6 +87,7 @@ Public Class xPoints4RhinoPlugin
     End Function
 
     Protected Overrides Function WriteFile(filename As String, index As Integer, doc As RhinoDoc, options As FileWriteOptions) As WriteFileResult
+        MyPlugin = _PlugIn
         Try
             MyPlugin.License.ValidateLicense(obj_LicenseLocation.All)
             ' If the license is not validated, the license info is shown and Exit Try falls
@@ -120,6 +129,7 @@ Public Class xPoints4RhinoPlugin
     End Function
 
     Protected Overrides Sub DisplayOptionsDialog(parent As IntPtr, description As String, extension As String)
+        MyPlugin = _PlugIn
         '' this is the Display Export Options dialog whith which you can 
         '' either configure the file export or display a dialog with information 
         '' about it.

@@ -20,6 +20,12 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 	Private Shared _instance As xPoints4RhinoPlugin
 
 	''' <summary>
+	''' The obj_PlugIn this plug-in made in OnLoad. MyPlugin is shared with the export plug-in,
+	''' so each call from Rhino points it back here.
+	''' </summary>
+	Private _PlugIn As obj_PlugIn
+
+	''' <summary>
 	''' Construtor
 	''' </summary>
 	Public Sub New()
@@ -67,6 +73,7 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 			' AddFileTypes and ReadFile use MyOptions and MyPlugin, so both must be set before
 			' loading succeeds.
 			MyPlugin = New obj_PlugIn(Me, My.Application.Info)
+			_PlugIn = MyPlugin
 
 		Catch ex As Exception
 			' Any failure, including the version check, becomes the load error shown in a dialog,
@@ -109,6 +116,7 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 	''' <param name="options">Command Options</param>
 	''' <returns></returns>
 	Protected Overrides Function AddFileTypes(options As FileReadOptions) As FileTypeList
+		MyPlugin = _PlugIn
 
 		' Create a list of extensions
 		Dim oExtensions As New List(Of String)
@@ -146,6 +154,7 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 	''' <param name="options">Common options that are used when reading or importing files.</param>
 	''' <returns></returns>
 	Protected Overrides Function ReadFile(filename As String, index As Integer, doc As RhinoDoc, options As FileReadOptions) As Boolean
+		MyPlugin = _PlugIn
 
 		Try
 
@@ -191,6 +200,7 @@ Public Class xPoints4RhinoPlugin : Inherits Rhino.PlugIns.FileImportPlugIn
 	''' <param name="description">The description of the options.</param>
 	''' <param name="extension">The extension that is being imported</param>
 	Protected Overrides Sub DisplayOptionsDialog(parent As IntPtr, description As String, [extension] As String)
+		MyPlugin = _PlugIn
 
 		Dim _Cmd As New cp_IOPoints
 		Dim _Form As New wf_ImportPoints(_Cmd)

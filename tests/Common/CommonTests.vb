@@ -101,6 +101,32 @@ Public Class CommonTests
     End Sub
 
     <Fact>
+    Public Sub EachPlugInAnswersRhinoWithItsOwnProduct()
+        Dim lvImport As New xPoints4Rhino_Import.xPoints4RhinoPlugin()
+        Dim lvExport As New xPoints4Rhino_Export.xPoints4RhinoPlugin()
+        Dim lvError As String = Nothing
+        Assert.Equal(LoadReturnCode.Success, lvImport.Load(lvError))
+        Assert.Equal(LoadReturnCode.Success, lvExport.Load(lvError))
+
+        lvImport.GetFileTypes(New FileReadOptions())
+        Assert.Equal("xPoints4RhinoImport", MyPlugin.License.AppInfo.AssemblyInfo.ProductName)
+        Assert.Equal("http://127.0.0.1:8765/xpoints4rhinoimport/1/help/", MyPlugin.AppInfo.RemoteVersionHelp())
+        Assert.Equal("http://127.0.0.1:8765/xpoints4rhinoimport/1/files/updates/xpoints4rhinoimport1.xml", MyPlugin.AppInfo.RemoteVersionUpdateInfo())
+
+        lvExport.GetFileTypes(New FileWriteOptions())
+        Assert.Equal("xPoints4RhinoExport", MyPlugin.License.AppInfo.AssemblyInfo.ProductName)
+
+        Dim lvProduct As String = Nothing
+        AnswerDialog(Of wf_About)(Sub() lvImport.Read(Path.Combine(Path.GetTempPath(), "CommonTests.xyz"), 0, RhinoDoc.ActiveDoc, New FileReadOptions()),
+                                  Sub(lvAbout)
+                                      lvProduct = MyPlugin.License.AppInfo.AssemblyInfo.ProductName
+                                      WaitFor(Function() lvAbout.lbLicenseInfo.Text <> "Please wait...")
+                                      lvAbout.Close()
+                                  End Sub)
+        Assert.Equal("xPoints4RhinoImport", lvProduct)
+    End Sub
+
+    <Fact>
     Public Sub OptionsDialogEditsTheExtensions()
         Using lvForm As New wf_Options(MyPlugin, MyOptions)
             lvForm.Show()

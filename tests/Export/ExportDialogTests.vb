@@ -10,6 +10,8 @@ Public Class ExportDialogTests
     <Fact>
     Public Sub ExportOptionsDialogAddsASectionAndOKSavesTheSettings()
         Dim lvPlugIn As New xPoints4RhinoPlugin()
+        Dim lvError As String = Nothing
+        Assert.Equal(Rhino.PlugIns.LoadReturnCode.Success, lvPlugIn.Load(lvError))
         AnswerDialog(Of wf_ExportPoints)(Sub() lvPlugIn.ShowOptionsDialog(IntPtr.Zero, "", "xyz"),
                                          Sub(lvForm)
                                              Assert.Equal({"Coordinates"}, lvForm.lvContent.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
