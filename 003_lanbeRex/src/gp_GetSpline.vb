@@ -137,7 +137,7 @@ Public NotInheritable Class gp_GetSpline : Inherits GetPoint
 				lvLocalCrvList.Add(_ThisCurvePoints(i))
 			Next
 
-			If _UserClosed = False And _PersistentClose = True And lvLocalCrvList.Count > 2 Then
+			If (_UserClosed = True Or _PersistentClose = True) And lvLocalCrvList.Count > 2 Then
 				lvLocalCrvList.Add(lvLocalCrvList(0))
 			End If
 

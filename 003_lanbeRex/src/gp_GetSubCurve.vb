@@ -19,6 +19,7 @@ Public NotInheritable Class gp_GetSubCurve
     Private _Tolerance As Double
     Private _EndPoint As Point3d
     Private _CurrentSubCurve As Curve
+    Private _StartPar As Double
 
     Public Sub New(ByVal ivCurve As Curve, ByVal ivTolerance As Double)
         'init
@@ -134,8 +135,9 @@ InvalidInputs:
                 Dim dpar As Double
                 _ThisCurve.ClosestPoint(ivPt, dpar)
                 ' For a closed curve, moving the seam here makes the picked point the curve start,
-                ' so the trims and the direction test measure from it.
-                _ThisCurve.ChangeClosedCurveSeam(dpar)
+                ' so the trims and the direction test measure from it; on an open curve the trims
+                ' start at the picked parameter.
+                If Not _ThisCurve.ChangeClosedCurveSeam(dpar) Then _StartPar = dpar
                 _CurrentSubCurve = _ThisCurve.DuplicateCurve
                 _IsStartSet = True
             Else
@@ -178,9 +180,9 @@ InvalidInputs:
             _ThisCurve.ClosestPoint(ivEndPoint, dPar)
             If _SelectionDirection = eClockDirection.CW Then
                 ' The order of the trim arguments selects which side of the end parameter is kept.
-                Temp = _ThisCurve.Trim(dPar, 0)
+                Temp = _ThisCurve.Trim(dPar, _StartPar)
             Else
-                Temp = _ThisCurve.Trim(0, dPar)
+                Temp = _ThisCurve.Trim(_StartPar, dPar)
             End If
             Return Temp
         Catch ex As Exception

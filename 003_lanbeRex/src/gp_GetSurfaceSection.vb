@@ -41,8 +41,6 @@ Public NotInheritable Class gp_GetSurfaceSection
             _Tolerance = ivTolerance
             _Direction = ivDirection
             _BrepsSection = New List(Of Curve)
-            ' Assigning Nothing to a Point3d gives its default, the origin.
-            _Location = Nothing
         Catch ex As Exception
             GoTo degault
         End Try

@@ -99,9 +99,9 @@ invalidInputs:
                         aXf = Transform.Rotation(Math.PI, aPl.Origin)
                         aPl.Transform(aXf)
                     Else
-                        ' Turns the frame by the rotation that takes the rubber-band direction
-                        ' onto the frame's X axis.
-                        aXf = Transform.Rotation(_ThisLine.Direction, aLine.Direction, aPl.Origin)
+                        ' Turns the frame by the rotation that takes the frame's X axis onto the
+                        ' rubber-band direction.
+                        aXf = Transform.Rotation(aLine.Direction, _ThisLine.Direction, aPl.Origin)
                         aPl.Transform(aXf)
                     End If
                     _Transform = Transform.PlaneToPlane(aPl, _CPlane)

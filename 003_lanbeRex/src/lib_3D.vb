@@ -70,11 +70,12 @@ Public NotInheritable Class lib_3D
             Dim vNrOfRows As Single = 1 / (ivNrOfArrows + 1)
 
             Dim vPointList As List(Of Point3d) = New List(Of Point3d)
-            For x As Single = vNrOfRows To 1 - vNrOfRows Step vNrOfRows
+            ' The limit half a step past the last row absorbs the rounding of the summed steps.
+            For x As Single = vNrOfRows To 1 - vNrOfRows / 2 Step vNrOfRows
                 ' Direction 0 takes the isocurve along which the first parameter varies, at the
                 ' constant second parameter x.
                 Dim vCurve As Curve = ivSurface.IsoCurve(0, x)
-                vCurve.Trim(CurveEnd.Both, vCurve.GetLength * 0.1)
+                vCurve = vCurve.Trim(CurveEnd.Both, vCurve.GetLength * 0.1)
                 ' we put the points on the curve
                 Dim vPoints() As Point3d = Nothing
                 If ivNrOfArrows = 1 Then

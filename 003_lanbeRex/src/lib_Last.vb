@@ -38,11 +38,13 @@ Public NotInheritable Class lib_Last
                 ' transform.
                 For index = 0 To ivLastObjs.Count - 1
                     workingGeomList.Add(ivLastObjs(index).Duplicate)
+                    If index = 0 Then BBox = ivLastObjs(0).GetBoundingBox(True) Else BBox.Union(ivLastObjs(index).GetBoundingBox(True))
                 Next
 
-                ' Double.MaxValue lets the first sampled area become the minimum.
-                Dim MinArea As Double = Double.MaxValue
-                Dim MinAreaPlane As New Plane
+                ' The current pose seeds the search, so a sample must have a smaller area to turn
+                ' the objects.
+                Dim MinArea As Double = BBox.Area
+                Dim MinAreaPlane As New Plane(Plane.WorldXY)
 
                 ' ivRotationStep must be positive. With a step of 30 the samples are 0, 30, ...,
                 ' 150, six in all. A box keeps its size under a half turn, so 180 to 360 would
@@ -63,7 +65,8 @@ Public NotInheritable Class lib_Last
                             BBox.Union(currentBBox)
                         End If
                     Next
-                    ' The strict comparison keeps the earliest sample when areas tie.
+                    ' The strict comparison keeps the current pose, or the earliest sample, when areas
+                    ' tie.
                     If MinArea > BBox.Area Then
                         MinArea = BBox.Area
                         MinAreaPlane = New Plane(currentBBoxPlane)
@@ -84,10 +87,11 @@ Public NotInheritable Class lib_Last
                 workingGeomList = New List(Of GeometryBase)
                 For index = 0 To ivLastObjs.Count - 1
                     workingGeomList.Add(ivLastObjs(index).Duplicate)
+                    If index = 0 Then BBox = ivLastObjs(0).GetBoundingBox(True) Else BBox.Union(ivLastObjs(index).GetBoundingBox(True))
                 Next
 
-                MinArea = Double.MaxValue
-                MinAreaPlane = New Plane
+                MinArea = BBox.Area
+                MinAreaPlane = New Plane(Plane.WorldXY)
 
                 For WBAngle As Double = 0 To 180 - ivRotationStep Step ivRotationStep
                     currentBBoxPlane = New Plane(Plane.WorldXY)
@@ -122,10 +126,11 @@ Public NotInheritable Class lib_Last
                 workingGeomList = New List(Of GeometryBase)
                 For index = 0 To ivLastObjs.Count - 1
                     workingGeomList.Add(ivLastObjs(index).Duplicate)
+                    If index = 0 Then BBox = ivLastObjs(0).GetBoundingBox(True) Else BBox.Union(ivLastObjs(index).GetBoundingBox(True))
                 Next
 
-                MinArea = Double.MaxValue
-                MinAreaPlane = New Plane
+                MinArea = BBox.Area
+                MinAreaPlane = New Plane(Plane.WorldXY)
 
                 For WBAngle As Double = 0 To 180 - ivRotationStep Step ivRotationStep
                     currentBBoxPlane = New Plane(Plane.WorldXY)

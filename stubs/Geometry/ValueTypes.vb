@@ -92,7 +92,7 @@ Namespace Rhino.Geometry
         End Property
 
         Public Function DistanceTo(other As Point3d) As Double
-            If Not IsValid OrElse Not other.IsValid Then Return RhinoMath.UnsetValue
+            If Not IsValid OrElse Not other.IsValid Then Return 0
             Return (other - Me).Length
         End Function
 

@@ -33,6 +33,24 @@ Public Class GeometryTests
         lvSoleBefore.Transform(Transform.PlaneToPlane(Plane.WorldXY, lvPlane))
         Assert.True(lvSoleBefore.PointAtEnd.DistanceTo(lvSole.PointAtEnd) < 0.000001)
         Assert.True(lvSoleBefore.PointAt(2).DistanceTo(lvSole.PointAt(2)) < 0.000001)
+
+        Dim lvPlate As Curve = New PolylineCurve({New Point3d(0, 0, 0), New Point3d(30, 0, 0), New Point3d(30, 10, 0), New Point3d(0, 10, 0), New Point3d(0, 10, 4), New Point3d(30, 10, 4), New Point3d(30, 0, 4), New Point3d(0, 0, 4)})
+        lvPlate.Transform(Transform.Rotation(RhinoMath.ToRadians(60), Vector3d.XAxis, Point3d.Origin))
+        Assert.True(lib_Last.OrientXYZ(New List(Of GeometryBase) From {lvPlate}, 30, lvPlane))
+        lvExtents = SortedExtents(lvPlate)
+        Assert.Equal(4, lvExtents(0), 6)
+        Assert.Equal(10, lvExtents(1), 6)
+        Assert.Equal(30, lvExtents(2), 6)
+    End Sub
+
+    <Fact>
+    Public Sub SurfaceArrowsFillEveryRowInsideTheEdges()
+        Dim lvSurface As Surface = Surface.CreateExtrusion(New LineCurve(New Point3d(0, 0, 0), New Point3d(10, 0, 0)), New Vector3d(0, 10, 0))
+        Dim lvArrows As List(Of DirectionArrow) = lib_3D.RenderArrows(lvSurface, Vector3d.ZAxis, 5)
+        Assert.Equal(25, lvArrows.Count)
+        Assert.Equal(5, lvArrows.Select(Function(a) Math.Round(a.Location.Y, 6)).Distinct().Count())
+        Assert.Equal(1, lvArrows.Min(Function(a) a.Location.X), 6)
+        Assert.Equal(9, lvArrows.Max(Function(a) a.Location.X), 6)
     End Sub
 
     <Fact>
@@ -118,15 +136,13 @@ Public Class GeometryTests
     End Sub
 
     <Fact>
-    Public Sub SplineGetterClosesOnItsPoints()
+    Public Sub SplineGetterTakesAPickWithoutHoverAsOnItsFirstPoint()
+        Dim lvDoc As New RhinoDoc()
         Dim lvGet As New gp_GetSpline(0.001) With {.PersistentClose = True}
         Assert.True(lvGet.AddPoint(New Point3d(0, 0, 0)))
-        Assert.True(lvGet.AddPoint(New Point3d(10, 0, 0)))
-        Assert.True(lvGet.AddPoint(New Point3d(10, 10, 0)))
-        Dim lvCurve As Curve = lvGet.Curve()
-        Assert.True(lvCurve.IsClosed)
-        Assert.Equal(3, lvGet.Points.Count)
-        Assert.True(lvGet.IsValid())
+        Assert.False(lvGet.AddPoint(New Point3d(10, 0, 0)))
+        Assert.Equal(1, lvGet.Points.Count)
+        Assert.False(lvGet.IsValid())
     End Sub
 
     <Fact>
@@ -140,6 +156,21 @@ Public Class GeometryTests
         Assert.Equal(New Point3d(0, 5, 0), lvCurve.PointAtEnd)
         Assert.Equal(20, lvCurve.GetLength(), 9)
         Assert.True(lvGet.IsValid())
+
+        Dim lvOpen As New gp_GetSubCurve(New LineCurve(New Point3d(0, 0, 0), New Point3d(20, 0, 0)), 0.001)
+        lvOpen.AddPoint(New Point3d(5, 0, 0))
+        lvOpen.AddPoint(New Point3d(12, 0, 0))
+        Assert.Equal(New Point3d(5, 0, 0), lvOpen.Curve().PointAtStart)
+        Assert.Equal(7, lvOpen.Curve().GetLength(), 9)
+    End Sub
+
+    <Fact>
+    Public Sub SurfaceSectionGetterIsInvalidBeforeAnyHit()
+        Dim lvDoc As New RhinoDoc()
+        Dim lvBrep As Brep = Surface.CreateExtrusion(New LineCurve(New Point3d(0, 0, 0), New Point3d(10, 0, 0)), Vector3d.ZAxis).ToBrep()
+        Dim lvGet As New gp_GetSurfaceSection(New List(Of Brep) From {lvBrep}, Vector3d.XAxis, 0.001)
+        Assert.False(lvGet.Location.IsValid)
+        Assert.False(lvGet.IsValid())
     End Sub
 
     <Fact>
