@@ -215,10 +215,10 @@ Friend Class wf_RepairCurves_Process
         End If
 
         ' Output
-        If lListOfOpenCrv.Count = 1 Then
+        If lListOfOpenCrv.Count = 1 And Not bkWorker.CancellationPending Then
 
-            ' OK only when exactly one closed curve remains. Several pieces, or a single open one,
-            ' fall through to Cancel.
+            ' OK only when exactly one closed curve remains and Cancel was not pressed. Several
+            ' pieces, or a single open one, fall through to Cancel.
             If lListOfOpenCrv(0).IsClosed Then
 
                 ' the first curve becomes a CLOSED Curve;

@@ -103,6 +103,26 @@ Public Class DocumentTests
     End Sub
 
     <Fact>
+    Public Sub CancelledRepairLeavesNoCurve()
+        Dim lvDoc As New RhinoDoc()
+        Dim lvA As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(10, 0, 0), New Point3d(10, 10, 0)}))
+        Dim lvB As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(10, 10, 0), New Point3d(0, 10, 0), New Point3d(0, 0.005, 0)}))
+        Using lvRepair As New obj_RepairCurves(New List(Of Guid) From {lvA, lvB})
+            ' A tiny step makes the join passes up to MaxTolerance last about a second.
+            Dim lvRepaired As Boolean = True
+            Dim lvWorker As ComponentModel.BackgroundWorker = Nothing
+            AnswerDialog(Of wf_RepairCurves_Process)(Sub() lvRepaired = lvRepair.Repair(0.00000001),
+                                                     Sub(lvForm)
+                                                         lvWorker = lvForm.bkWorker
+                                                         lvForm.btCancel.PerformClick()
+                                                     End Sub)
+            Assert.False(lvRepaired)
+            Assert.True(WaitFor(Function() Not lvWorker.IsBusy))
+            Assert.Null(lvRepair.ClosedCurve)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PiecesThatDoNotMeetAreNotRepaired()
         Dim lvDoc As New RhinoDoc()
         Dim lvA As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(10, 0, 0), New Point3d(10, 10, 0)}))
