@@ -483,7 +483,7 @@ Partial Public NotInheritable Class obj_CommandItem
             Dim ivPlane As exPlane = Nothing
             If TypeOf Plane Is exPlane Then
                 ivPlane = Plane
-            Else : ivPlane = Plane.WorldXY
+            Else : ivPlane = exPlane.WorldXY
                 System.Diagnostics.Debugger.Break()
             End If
             Dim ivGeoPlane As Rhino.Geometry.Plane = ivPlane.Plane()

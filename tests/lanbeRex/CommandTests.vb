@@ -37,6 +37,14 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub StepWhosePlaneIsNoExPlaneWorksOnWorldXY()
+        Dim lvGeometry As GeometryBase = New LineCurve(New Point3d(1, 0, 0), New Point3d(2, 0, 0))
+        Assert.True(New obj_CommandItem With {.CommandType = obj_CommandItem.eCommandType.Move, .Point = New XYZ(10, 0, 0), .Plane = "Top"}.ApplyCommand(lvGeometry, 0.001))
+        Assert.True(New obj_CommandItem With {.CommandType = obj_CommandItem.eCommandType.Rotate, .Plane = "Top", .Value = 90}.ApplyCommand(lvGeometry, 0.001))
+        Assert.True(CType(lvGeometry, Curve).PointAtStart.DistanceTo(New Point3d(0, 11, 0)) < 0.000001)
+    End Sub
+
+    <Fact>
     Public Sub ConditionsCompareRawText()
         Dim lvItem As New obj_CommandItem
         Assert.True(lvItem.EvaluateCondition(""))
