@@ -203,9 +203,9 @@ Public NotInheritable Class obj_GradingStandardItem : Implements IDisposable
     ''' </summary>
     Function SizeValidate(ivValue As Double) As Decimal
         Try
-            Dim iVal As String = ivValue.ToString 'to decimal has format according to culture setting and system ins menu
+            Dim iVal As String = ivValue.ToString(Globalization.CultureInfo.InvariantCulture) 'the decimal point is "." in every culture
             Dim iDecim As Double
-            If _HalfSize = False Then iVal = CInt(iVal).ToString
+            If _HalfSize = False Then iVal = CInt(ivValue).ToString
             If _HalfSize = True Then
                 If lib_Math.IsInteger(iVal) = False Then
                     Dim iStrVal As String = iVal.ToString
@@ -228,7 +228,7 @@ Public NotInheritable Class obj_GradingStandardItem : Implements IDisposable
                     End If
                 End If
             End If
-            iDecim = CDbl(iVal)
+            iDecim = Val(iVal)
             If iDecim < _Minimum Then iDecim = _Minimum
             If iDecim > _Maximum Then iDecim = _Maximum
             Return New Decimal(iDecim)

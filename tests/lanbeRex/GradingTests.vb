@@ -80,15 +80,23 @@ Public Class GradingTests
     End Sub
 
     <Fact>
-    Public Sub SizeValidateSnapsToTheStepAndClampsToTheRange()
-        Dim lvHalf As New obj_GradingStandardItem(True, Guid.NewGuid.ToString, "Half", New obj_LastIncrements, True, 36, 46)
-        Assert.Equal(40.0D, lvHalf.SizeValidate(40.2))
-        Assert.Equal(40.5D, lvHalf.SizeValidate(40.3))
-        Assert.Equal(41.0D, lvHalf.SizeValidate(40.8))
-        Assert.Equal(46D, lvHalf.SizeValidate(50))
-        Assert.Equal(36D, lvHalf.SizeValidate(30))
-        lvHalf.HalfSize = False
-        Assert.Equal(41D, lvHalf.SizeValidate(40.6))
+    Public Sub SizeValidateSnapsToTheStepAndClampsToTheRangeInEveryCulture()
+        Dim lvCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            For Each lvName As String In {"en-US", "de-DE", "it-IT"}
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(lvName)
+                Dim lvHalf As New obj_GradingStandardItem(True, Guid.NewGuid.ToString, "Half", New obj_LastIncrements, True, 36, 46)
+                Assert.Equal(40.0D, lvHalf.SizeValidate(40.2))
+                Assert.Equal(40.5D, lvHalf.SizeValidate(40.3))
+                Assert.Equal(41.0D, lvHalf.SizeValidate(40.8))
+                Assert.Equal(46D, lvHalf.SizeValidate(50))
+                Assert.Equal(36D, lvHalf.SizeValidate(30))
+                lvHalf.HalfSize = False
+                Assert.Equal(41D, lvHalf.SizeValidate(40.6))
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = lvCulture
+        End Try
     End Sub
 
     <Fact>
