@@ -90,12 +90,18 @@ Public Class DocumentTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Two open pieces in a new document: a square's halves whose ends meet but for the gap at the end.
+    ''' </summary>
+    Private Shared Function Pieces(ByVal ivGap As Double) As List(Of Guid)
+        Dim lvDoc As New RhinoDoc()
+        Return New List(Of Guid) From {lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(10, 0, 0), New Point3d(10, 10, 0)})),
+                                       lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(10, 10, 0), New Point3d(0, 10, 0), New Point3d(0, ivGap, 0)}))}
+    End Function
+
     <Fact>
     Public Sub OpenPiecesThatMeetAreRepairedIntoOneClosedCurve()
-        Dim lvDoc As New RhinoDoc()
-        Dim lvA As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(10, 0, 0), New Point3d(10, 10, 0)}))
-        Dim lvB As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(10, 10, 0), New Point3d(0, 10, 0), New Point3d(0, 0.005, 0)}))
-        Using lvRepair As New obj_RepairCurves(New List(Of Guid) From {lvA, lvB})
+        Using lvRepair As New obj_RepairCurves(Pieces(0.005))
             Assert.True(lvRepair.Repair(0.001))
             Assert.True(lvRepair.ClosedCurve.IsClosed)
             Assert.Equal(40, lvRepair.ClosedCurve.GetLength(), 2)
@@ -104,10 +110,7 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub CancelledRepairLeavesNoCurve()
-        Dim lvDoc As New RhinoDoc()
-        Dim lvA As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(10, 0, 0), New Point3d(10, 10, 0)}))
-        Dim lvB As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(10, 10, 0), New Point3d(0, 10, 0), New Point3d(0, 0.005, 0)}))
-        Using lvRepair As New obj_RepairCurves(New List(Of Guid) From {lvA, lvB})
+        Using lvRepair As New obj_RepairCurves(Pieces(0.005))
             ' A tiny step makes the join passes up to MaxTolerance last about a second.
             Dim lvRepaired As Boolean = True
             Dim lvWorker As ComponentModel.BackgroundWorker = Nothing
@@ -124,10 +127,7 @@ Public Class DocumentTests
 
     <Fact>
     Public Sub PiecesThatDoNotMeetAreNotRepaired()
-        Dim lvDoc As New RhinoDoc()
-        Dim lvA As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(10, 0, 0), New Point3d(10, 10, 0)}))
-        Dim lvB As Guid = lvDoc.Objects.AddCurve(New PolylineCurve({New Point3d(10, 10, 0), New Point3d(0, 10, 0), New Point3d(0, 1, 0)}))
-        Using lvRepair As New obj_RepairCurves(New List(Of Guid) From {lvA, lvB})
+        Using lvRepair As New obj_RepairCurves(Pieces(1))
             Assert.False(lvRepair.Repair(0.001))
             Assert.Null(lvRepair.ClosedCurve)
         End Using
