@@ -302,6 +302,8 @@ Public NotInheritable Class wf_Options
         My.Settings.Reset()
         My.Settings.Save()
 
+        ' DirectoryInfo keeps the state it read before obj_PlugIn created the folder.
+        _PlugIn.AppInfo.AppData.Refresh()
         If _PlugIn.AppInfo.AppData.Exists Then
             _PlugIn.AppInfo.AppData.Delete(True)
         End If

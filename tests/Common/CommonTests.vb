@@ -158,6 +158,10 @@ Public Class CommonTests
     Public Sub OptionsDialogRestoresTheDefaults()
         Dim lvOptions As New obj_Options() With {.Description = "Points", .Extensions = New List(Of String) From {"asc"}}
         lvOptions.Save()
+        ' The first session creates the data folder while loading.
+        If MyPlugin.AppInfo.AppData.Exists Then MyPlugin.AppInfo.AppData.Delete(True)
+        Dim lvNews As String = Path.Combine(LoadCommon().AppInfo.AppData.FullName, "Web", "news.html")
+        File.WriteAllText(lvNews, "news")
         Using lvForm As New wf_Options(MyPlugin, New obj_Options())
             lvForm.Show()
             Assert.Equal("Points", lvForm.tbDescription.Text)
@@ -165,6 +169,7 @@ Public Class CommonTests
             Assert.Equal("ASCII XYZ Files", lvForm.tbDescription.Text)
             Assert.Equal({"xyz", "pts", "txt"}, lvForm.Data.Extensions)
             Assert.True(MyPlugin.AppInfo.AppData.GetDirectories("Web").Any())
+            Assert.False(File.Exists(lvNews))
         End Using
     End Sub
 
