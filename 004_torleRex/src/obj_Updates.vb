@@ -252,18 +252,10 @@ Public NotInheritable Class obj_Updates
                                 Else
                                     _QueryResult = eQueryResult.VersionUptodate
                                 End If
-                                If _LastSRVersion.Minor > _AppInfo.AssemblyInfo.Version.Minor Then
+                                If _LastSRVersion > _AppInfo.AssemblyInfo.Version Then
                                     _QueryResult = _QueryResult Or eQueryResult.SRAvailable
                                 Else
-                                    If _LastSRVersion.Build > _AppInfo.AssemblyInfo.Version.Build Then
-                                        _QueryResult = _QueryResult Or eQueryResult.SRAvailable
-                                    Else
-                                        If _LastSRVersion.Revision > _AppInfo.AssemblyInfo.Version.Revision Then
-                                            _QueryResult = _QueryResult Or eQueryResult.SRAvailable
-                                        Else
-                                            _QueryResult = _QueryResult Or eQueryResult.SRUptodate
-                                        End If
-                                    End If
+                                    _QueryResult = _QueryResult Or eQueryResult.SRUptodate
                                 End If
                             Else
                                 _QueryResult = eQueryResult.DownloadFailed

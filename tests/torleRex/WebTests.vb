@@ -64,6 +64,16 @@ Public Class WebTests
         lvUpdates = New obj_Updates(lvOther, lvPlugIn.d)
         lvUpdates.CheckUpdates()
         Assert.Equal(obj_Updates.eQueryResult.ServerFailure, lvUpdates.QueryResult)
+
+        ' A service release older than the running 7.0.0.0, served on a site of its own.
+        Dim lvServed As DirectoryInfo = _Folder.CreateSubdirectory("torlerex/7/files/updates")
+        File.WriteAllText(Path.Combine(lvServed.FullName, "torlerex7.xml"), "<obj_Updates><Version>4.0.0.0</Version><LastSRVersion>6.0.5.0</LastSRVersion><LastSRRemoteFile>http://127.0.0.1:8768/sr.zip</LastSRRemoteFile>" &
+                          "<LastVersion>7.0.0.0</LastVersion><LastVersionPage>http://127.0.0.1:8768/</LastVersionPage></obj_Updates>")
+        Using lvSite As New WebSite.obj_WebSite(_Folder.FullName, 8768)
+            lvUpdates = New obj_Updates(New obj_AppInfo(lvOther.AssemblyInfo, lvSite.Address, obj_AppInfo.eAppType.Unset), lvPlugIn.d)
+            Assert.Null(lvUpdates.CheckUpdates())
+            Assert.Equal(obj_Updates.eQueryResult.VersionUptodate Or obj_Updates.eQueryResult.SRUptodate, lvUpdates.QueryResult)
+        End Using
     End Sub
 
 End Class
