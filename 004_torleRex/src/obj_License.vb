@@ -754,6 +754,7 @@ ExitError:
 
             If My.Settings.sys_LoginErrorCounter >= 3 Then
                 MessageBox.Show(_Dictionary.Get("The access is locked"), My.Application.Info.CompanyName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
             End If
 
             If (ivUser = "admin" And ivPassword = "<ADMIN_PASSWORD>") Or

@@ -89,6 +89,17 @@ Public Class WebFormTests
                                   Function(lvDialog) lvDialog.GetType().Name = "wf_LicenseTools")
             Assert.Equal("wf_LicenseTools", lvTools)
             Assert.Equal(0, torleRex.My.MySettings.Default.sys_LoginErrorCounter)
+
+            ' After three wrong logins even the right password is refused.
+            torleRex.My.MySettings.Default.sys_LoginErrorCounter = 3
+            lvTools = Nothing
+            AnswerDialog(Of Form)(Sub() Assert.Equal("The access is locked", AnswerMessage(Sub() lvLogin("<ADMIN_PASSWORD>"))),
+                                  Sub(lvDialog)
+                                      lvTools = lvDialog.GetType().Name
+                                      lvDialog.Close()
+                                  End Sub,
+                                  Function(lvDialog) lvDialog.GetType().Name = "wf_LicenseTools")
+            Assert.Null(lvTools)
         End Using
     End Sub
 
