@@ -806,11 +806,10 @@ Friend Class wf_LicenseTools
 
                 _SessionLicense.Properties.VolumeInfo = tbVolumeInfo.Text
                 _SessionLicense.Properties.SerialNumber = tbSerialNumber.Text
-                ' The picker values go through ToString, so they pass through the current
-                ' culture's date format.
-                _SessionLicense.Properties.ExpirationDate = dtpExpirationDate.Value.ToString
-                _SessionLicense.Properties.LastUsageDate = dtpLastUsageDate.Value.ToString
-                _SessionLicense.Properties.SessionExpiration = dtpSessionExpiration.Value.ToString
+                ' The pickers show UTC values.
+                _SessionLicense.Properties.ExpirationDate = Date.SpecifyKind(dtpExpirationDate.Value, DateTimeKind.Utc)
+                _SessionLicense.Properties.LastUsageDate = Date.SpecifyKind(dtpLastUsageDate.Value, DateTimeKind.Utc)
+                _SessionLicense.Properties.SessionExpiration = Date.SpecifyKind(dtpSessionExpiration.Value, DateTimeKind.Utc)
 
             Catch ex As Exception
                 MessageBox.Show(ex.Message + Environment.NewLine + ex.StackTrace, My.Application.Info.CompanyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -40,6 +40,30 @@ Public Class LicenseTests
     End Sub
 
     <Fact>
+    Public Sub LicenceToolsSaveThePickedDatesOutsideUTC()
+        Dim lvLicense As obj_License = NewLicense()
+        Dim lvFile As New FileInfo(Path.Combine(lvLicense.AppInfo.AppData.FullName, "torleRex.lic"))
+        lvFile.Directory.Create()
+        Environment.SetEnvironmentVariable("TZ", "Asia/Tokyo")
+        TimeZoneInfo.ClearCachedData()
+        Try
+            Using lvTools As New wf_LicenseTools(lvLicense.AppInfo, New obj_Dictionary())
+                lvTools.Show()
+                lvTools.cbType.SelectedIndex = lvTools.cbType.FindString(obj_LicenseProperties.eLicenseType.Evaluation.ToString)
+                lvTools.dtpExpirationDate.Value = New Date(2030, 1, 2, 12, 0, 0)
+                lvTools.msMainLicense_Save_LocalDrive.PerformClick()
+            End Using
+            Dim lvRead As obj_LicenseProperties = Nothing
+            Assert.True(obj_LicenseProperties.ParseXML(lvLicense.TryDecode(File.ReadAllText(lvFile.FullName)), lvRead))
+            Assert.Equal(New Date(2030, 1, 2, 12, 0, 0), lvRead.ExpirationDate)
+        Finally
+            Environment.SetEnvironmentVariable("TZ", Nothing)
+            TimeZoneInfo.ClearCachedData()
+            lvFile.Delete()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LicenseStoredInSettingsReadsBackOnlyUnderItsKey()
         Dim lvLicense As obj_License = NewLicense()
         lvLicense.Properties.SetApp("torleRex")
