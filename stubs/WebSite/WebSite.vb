@@ -35,7 +35,12 @@ Public NotInheritable Class obj_WebSite
     Private Sub Listen()
         Try
             Do
-                Answer(_Listener.GetContext())
+                Dim lvContext As HttpListenerContext = _Listener.GetContext()
+                Try
+                    Answer(lvContext)
+                Catch ex As Exception
+                    ' One failed answer (e.g. its client went away) does not end the loop.
+                End Try
             Loop
         Catch ex As Exception
             ' The listener was stopped.
