@@ -16,6 +16,7 @@ Public NotInheritable Class obj_DownloadTray
 
     Private _DownloadDialog As wf_DownloadFile
     Private _Worker As BackgroundWorker
+    Private _UIContext As Threading.SynchronizationContext
 
     Private _BytesReceived As Double
     Private _TotalBytes As Double
@@ -33,6 +34,7 @@ Public NotInheritable Class obj_DownloadTray
         _MainMenu.Items.Add(_MainMenu_Cancel)
         _Tray = New NotifyIcon() With {.Icon = My.Resources.download, .Text = _Dictionary.Get("Download"), .ContextMenuStrip = _MainMenu, .Visible = True}
         AddHandler Me.ThreadExit, AddressOf AppContext_ThreadExit
+        _UIContext = Threading.SynchronizationContext.Current
 
         _Worker = New BackgroundWorker() With {.WorkerSupportsCancellation = True}
         AddHandler _Worker.DoWork, AddressOf DoWork
@@ -98,13 +100,14 @@ SalirSinError:
     Private Sub BytesReceivedChanged(ivBytesReceived As Double)
         _BytesReceived = ivBytesReceived
         ' Both handlers rebuild the tooltip from both stored values, so the total shows as zero
-        ' until it arrives. NotifyIcon.Text rejects text over 63 characters.
-        _Tray.Text = String.Format(_Dictionary.Get("Receibed {0} of {1}"), lib_Web.BytesToWord(_BytesReceived), lib_Web.BytesToWord(_TotalBytes))
+        ' until it arrives. NotifyIcon.Text rejects text over 63 characters. The download raises
+        ' these events on other threads, so the text is set on the tray's (UI) thread.
+        _UIContext.Post(Sub(ivText) _Tray.Text = CStr(ivText), String.Format(_Dictionary.Get("Receibed {0} of {1}"), lib_Web.BytesToWord(_BytesReceived), lib_Web.BytesToWord(_TotalBytes)))
         md_App.pAppLog.Add(String.Format("> obj_DownloadContext.BytesReceivedChanged Event {0} of {1}", lib_Web.BytesToWord(_BytesReceived), lib_Web.BytesToWord(_TotalBytes)))
     End Sub
     Private Sub TotalBytesChanged(ivTotalBytes As Double)
         _TotalBytes = ivTotalBytes
-        _Tray.Text = String.Format(_Dictionary.Get("Receibed {0} of {1}"), lib_Web.BytesToWord(_BytesReceived), lib_Web.BytesToWord(_TotalBytes))
+        _UIContext.Post(Sub(ivText) _Tray.Text = CStr(ivText), String.Format(_Dictionary.Get("Receibed {0} of {1}"), lib_Web.BytesToWord(_BytesReceived), lib_Web.BytesToWord(_TotalBytes)))
         md_App.pAppLog.Add(String.Format("> obj_DownloadContext.TotalBytesChanged Event {0} of {1}", lib_Web.BytesToWord(_BytesReceived), lib_Web.BytesToWord(_TotalBytes)))
     End Sub
 

@@ -53,6 +53,26 @@ Public Class WebTests
     End Sub
 
     <Fact>
+    Public Sub HelperFetchesALargeFileWholeEachTimeAlsoAfterAClientWentAway()
+        Dim lvBytes(5 * 1024 * 1024 - 1) As Byte
+        Call New Random(16).NextBytes(lvBytes)
+        Dim lvServed As DirectoryInfo = _Folder.CreateSubdirectory("served")
+        File.WriteAllBytes(Path.Combine(lvServed.FullName, "large.bin"), lvBytes)
+        Using lvSite As New WebSite.obj_WebSite(lvServed.FullName, 8767)
+            ' A client goes away mid-transfer; the site must still answer the downloads below.
+            Dim lvRequest As WebRequest = WebRequest.Create("http://127.0.0.1:8767/large.bin")
+            lvRequest.GetResponse().GetResponseStream().ReadByte()
+            lvRequest.Abort()
+            ' The helper failed in about one run of three, so it downloads several times.
+            For lvRun = 1 To 8
+                Assert.Equal(lib_Web.eDownloadResult.Success, lib_Web.DownloadFile("http://127.0.0.1:8767/large.bin", _Folder, _Folder, New obj_Dictionary()))
+                Assert.True(lvBytes.SequenceEqual(File.ReadAllBytes(Path.Combine(_Folder.FullName, "large.bin"))))
+                File.Delete(Path.Combine(_Folder.FullName, "large.bin"))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UpdateCheckReadsTheServedDescription()
         Dim lvPlugIn = LoadCommon()
         Dim lvUpdates As New obj_Updates(lvPlugIn.AppInfo, lvPlugIn.d)
