@@ -648,16 +648,16 @@ Public Class cp_IOPoints : Implements IDisposable
             If String.IsNullOrWhiteSpace(_DecimalSeparator) Then Return False
             If _DecimalSeparator.Length <> 1 Then Return False
             If _UnitsDirection = eUnitsDirection.Unset Then Return False
-            If _AngleType = eAngleType.Unset Then Return False
+            If _UnitsDirection <> eUnitsDirection.IJK AndAlso _AngleType = eAngleType.Unset Then Return False
 
             ' Zero decimals is allowed; only a negative count fails.
             If _DecimalResolution < 0 Then Return False
 
 
             If _Format = eDataFormat.Explicit Then
-                If _ExplicitValues Is Nothing OrElse _ExplicitValues.Count <> 6 Then Return False
+                If _ExplicitValues Is Nothing OrElse _ExplicitValues.Count <> 7 Then Return False
             ElseIf _Format = eDataFormat.Columns Then
-                If _ColumnValues Is Nothing OrElse _ColumnValues.Count <> 6 Then Return False
+                If _ColumnValues Is Nothing OrElse _ColumnValues.Count <> 7 Then Return False
 
                 ' Column format needs a nonzero splitter byte.
                 If _ASCIIColumnSplitter = 0 Then Return False
