@@ -29,7 +29,7 @@ Public Class lib_CommonSettings
 
             ElseIf (TypeOf My.Settings(ivSettingName) Is Point) Then
 
-                lvRet = CType(lvSetting.Property.DefaultValue, Point)
+                lvRet = CType(System.ComponentModel.TypeDescriptor.GetConverter(GetType(Point)).ConvertFromInvariantString(CStr(lvSetting.Property.DefaultValue)), Point)
 
             ElseIf (TypeOf My.Settings(ivSettingName) Is System.Collections.Specialized.StringCollection) Then
 
@@ -155,10 +155,9 @@ Public Class lib_CommonSettings
             Else
 
                 System.Diagnostics.Debugger.Break()
+                My.Settings.PropertyValues(ivSettingName).PropertyValue = ivValue
 
             End If
-
-            My.Settings.PropertyValues(ivSettingName).PropertyValue = ivValue
 
             Return True
 
