@@ -210,8 +210,8 @@ Public NotInheritable Class obj_PlugIn
     End Function
 
     Public Sub CreateAppDataFolders()
-        ' All three steps share one Try, so a failure in the telemetry part also skips creating
-        ' the Web folder, and nothing is reported.
+        ' All three steps share one Try. A log that cannot be deleted is skipped and its error
+        ' printed; any other failure skips the remaining steps, and nothing is reported.
         Try
             Dim TelemetryFolder As String = Me._AppInfo.AppData.FullName & "\Telemetry"
             Dim DirTelemetry As System.IO.DirectoryInfo = New IO.DirectoryInfo(TelemetryFolder)
@@ -221,7 +221,11 @@ Public NotInheritable Class obj_PlugIn
                 For Each TelemetryFile As System.IO.FileInfo In DirTelemetry.EnumerateFiles("*.log")
                     ' Only *.log files are removed. One last written 8 days ago is deleted; one
                     ' written 7 days ago is kept.
-                    If DateDiff(DateInterval.Day, TelemetryFile.LastWriteTime, Now) > 7 Then TelemetryFile.Delete()
+                    Try
+                        If DateDiff(DateInterval.Day, TelemetryFile.LastWriteTime, Now) > 7 Then TelemetryFile.Delete()
+                    Catch exFile As Exception
+                        Rhino.RhinoApp.WriteLine(exFile.Message)
+                    End Try
                 Next
             End If
             '
