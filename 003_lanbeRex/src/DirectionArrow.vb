@@ -19,6 +19,7 @@ Public NotInheritable Class DirectionArrow
     Implements IDisposable
 
     Private _disposed As Boolean = False
+    <System.NonSerialized()>
     Dim _handle As New Microsoft.Win32.SafeHandles.SafeFileHandle(IntPtr.Zero, True)
 
     Private _Location As Point3d
@@ -68,7 +69,7 @@ Public NotInheritable Class DirectionArrow
         If _disposed Then Return
 
         If disposing Then
-            _handle.Dispose()
+            If _handle IsNot Nothing Then _handle.Dispose()
             ' Free any other managed objects here.
         End If
 
