@@ -258,7 +258,7 @@ FalseExit:
                         Return gp_CustomGetResult.Enter
                     ElseIf _ResultARM = gp_CustomGetResult.Undo Then
                         _ResultARM = Rhino.Input.GetResult.[Nothing]
-                        Return Rhino.Input.GetResult.Point
+                        Return gp_CustomGetResult.Undo
                     ElseIf _ResultARM = gp_CustomGetResult.Redo Then
                         _ResultARM = Rhino.Input.GetResult.[Nothing]
                         Return gp_CustomGetResult.Redo
