@@ -214,6 +214,7 @@ Public NotInheritable Class IJK
                 _I = L.X
                 _J = L.Y
                 _K = L.Z
+                Return True
             End If
         Catch ex As Exception
         End Try
@@ -230,6 +231,7 @@ Public NotInheritable Class IJK
                 _I = L.X
                 _J = L.Y
                 _K = L.Z
+                Return True
             End If
         Catch ex As Exception
         End Try
