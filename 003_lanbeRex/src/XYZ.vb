@@ -263,7 +263,7 @@ DiscardBadItem:
     End Function
     Public Function DistanceTo(ByVal item As Point3d) As Double
         Try
-            If item = Nothing Then Return [Double].NaN
+            If item = Rhino.Geometry.Point3d.Unset Then Return [Double].NaN
             If item.IsValid = False Then Return [Double].NaN
             Dim pt0 = Me.Point3d
             If pt0.IsValid = False Then Return [Double].NaN
