@@ -420,8 +420,11 @@ Partial Public NotInheritable Class exPlane
 
     Public Shared ReadOnly Property Unset() As exPlane
         Get
-            Dim i As XYZ = XYZ.Unset
-            Return New exPlane(i, i, i)
+            Dim item As New exPlane
+            item._Origin = XYZ.Unset
+            item._XPoint = XYZ.Unset
+            item._YPoint = XYZ.Unset
+            Return item
         End Get
     End Property
 
