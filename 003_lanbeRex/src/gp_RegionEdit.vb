@@ -624,6 +624,7 @@ ReturnNothing:
                 Else
                     iDir = -_Translation.Y
                 End If
+                If _RegionSelDirection = eClockDirection.CCW Then iDir = -iDir
             End If
             If Math.Abs(_Translation.Y) >= _Tolerance Then
                 Dim iOffset() As Curve = iFCrv.Offset(Plane.WorldXY, iDir, _Tolerance, CurveOffsetCornerStyle.Smooth)
