@@ -54,6 +54,13 @@ Friend Class gp_RegionEdit_Textbox : Inherits System.Windows.Forms.Form
 		MyBase.Dispose()
 	End Sub
 
+	Private Sub Me_Disposed(sender As Object, e As System.EventArgs) Handles MyBase.Disposed
+		If _MouseCall IsNot Nothing Then
+			_MouseCall.Enabled = False
+			RemoveHandler _MouseCall.OnMouseEvent, AddressOf OnMouseEvent
+		End If
+	End Sub
+
 	Private Sub Me_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Try
 			tbValue.Focus()
