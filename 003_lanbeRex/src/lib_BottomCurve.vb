@@ -876,7 +876,7 @@ ellipseX:
             If Not fipList.Count = 1 Then
                 Exit Function
             End If
-            maxminXLine.ToNurbsCurve.ClosestPoint(fipList(0), bb)
+            chkLine.ToNurbsCurve.ClosestPoint(fipList(0), bb)
 
             Dim arc5 As Arc
 
@@ -1192,7 +1192,7 @@ ErrorHandler:
             nCrvArray = Nothing
             ptList2 = Nothing
 
-            nCrvArray = nCurve.Split(bSurface, ivTolerance, ivToleranceAngle)
+            nCrvArray = nCurve.Split(bSurface, ivTolerance, RhinoMath.ToRadians(ivToleranceAngle))
             If nCrvArray Is Nothing OrElse
                 Not nCrvArray.Length = 2 Then Return Nothing
 
