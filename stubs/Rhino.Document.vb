@@ -70,7 +70,8 @@ Namespace Rhino.DocObjects
         Private Shared _lastSerialNumber As UInteger
         Private _selected As Boolean
 
-        Friend Sub New(geometry As GeometryBase, attributes As ObjectAttributes)
+        Friend Sub New(geometry As GeometryBase, attributes As ObjectAttributes, document As RhinoDoc)
+            Me.Document = document
             Me.Geometry = geometry
             Me.Attributes = attributes
             Id = Guid.NewGuid()
@@ -79,6 +80,7 @@ Namespace Rhino.DocObjects
         End Sub
 
         Public ReadOnly Property Id As Guid
+        Public ReadOnly Property Document As RhinoDoc
         Public ReadOnly Property Geometry As GeometryBase
         Public ReadOnly Property Attributes As ObjectAttributes
         Public ReadOnly Property RuntimeSerialNumber As UInteger
@@ -239,6 +241,11 @@ Namespace Rhino.DocObjects
 
     Public NotInheritable Class InstanceDefinition
         Public ReadOnly Property Id As Guid
+
+        ' No definition gets member objects here.
+        Public Function GetObjects() As RhinoObject()
+            Return New RhinoObject() {}
+        End Function
     End Class
 
 End Namespace
@@ -257,7 +264,7 @@ Namespace Rhino.DocObjects.Tables
         Public Function Add(geometry As GeometryBase, Optional attributes As ObjectAttributes = Nothing) As Guid
             If geometry Is Nothing Then Return Guid.Empty
             Dim atts = If(attributes Is Nothing, New ObjectAttributes With {.LayerIndex = _doc.Layers.CurrentLayerIndex}, attributes.Duplicate())
-            Dim obj As New RhinoObject(If(geometry.Duplicate(), geometry), atts)
+            Dim obj As New RhinoObject(If(geometry.Duplicate(), geometry), atts, _doc)
             _objects.Add(obj)
             Return obj.Id
         End Function

@@ -225,12 +225,11 @@ Public NotInheritable Class lib_Cast
         Try
             If ivRhObj IsNot Nothing Then
                 If ivRhObj.IsInstanceDefinitionGeometry = True Then
-                    ' Only the active document's definition table is searched.
-                    Dim defin_tb = RhinoDoc.ActiveDoc.InstanceDefinitions
+                    ' The definition table of the object's own document is searched.
+                    Dim defin_tb = ivRhObj.Document.InstanceDefinitions
                     For Each defin_rh In defin_tb
-                        ' Ids are matched as lowercase strings, so letter case in the text form of
-                        ' the Guid does not matter.
-                        If ivRhObj.Id.ToString.ToLower = defin_rh.Id.ToString.ToLower Then
+                        ' A definition matches when the object is one of its member objects.
+                        If Array.Exists(defin_rh.GetObjects(), Function(o) o.Id = ivRhObj.Id) Then
                             ' This is the table's own definition object, not a duplicate.
                             Return defin_rh
                         End If
@@ -423,9 +422,8 @@ Public NotInheritable Class lib_Cast
 
     Public Shared Function SubD(ivRhObj As RhinoObject) As SubD
         Try
-            ' No Duplicate is called here, unlike the other getters; the result is whatever the
-            ' cast yields.
-            If ivRhObj IsNot Nothing Then Return TryCast(ivRhObj.Geometry, Rhino.Geometry.SubD)
+            ' A wrong kind makes TryCast yield Nothing, so Duplicate throws, giving Nothing.
+            If ivRhObj IsNot Nothing Then Return TryCast(TryCast(ivRhObj.Geometry, Rhino.Geometry.SubD).Duplicate, Rhino.Geometry.SubD)
         Catch ex As Exception
 
         End Try
@@ -465,9 +463,9 @@ Public NotInheritable Class lib_Cast
         Try
             If ivRhObj IsNot Nothing Then
                 Dim textdot_rh = TryCast(ivRhObj.Geometry, Rhino.Geometry.TextDot)
-                ' Only Text and Point are carried over to the new dot. Geometry that is not a dot
-                ' makes textdot_rh Nothing, and reading Text then throws.
-                Dim textdot_dupl = New Rhino.Geometry.TextDot(textdot_rh.Text, textdot_rh.Point)
+                ' The whole dot is duplicated. Geometry that is not a dot
+                ' makes textdot_rh Nothing, and Duplicate then throws.
+                Dim textdot_dupl = TryCast(textdot_rh.Duplicate, Rhino.Geometry.TextDot)
                 Return textdot_dupl
             End If
         Catch ex As Exception
