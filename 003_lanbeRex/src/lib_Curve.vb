@@ -311,6 +311,8 @@ Public NotInheritable Class lib_Curve
                   ' both loops.
                   ivCrv(i) = vCurveToJoin(0).DuplicateCurve()
                   ivCrv(u) = Nothing
+                  vTan_01_Start = ivCrv(i).TangentAtStart
+                  vTan_02_Start = ivCrv(i).TangentAtEnd
 
 
                 End If
