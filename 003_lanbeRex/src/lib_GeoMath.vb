@@ -145,7 +145,7 @@ EndSub:
 
     Public Shared Function AverageLine(ivPoints As List(Of Point3d), ByRef iovAverage As Double) As Line
         Try
-            Dim Line_ As Line
+            Dim Line_ As Line = Line.Unset
             Dim pt As Point3d
             Dim tmpLine As Line
             Dim PtCloud As PointCloud = New PointCloud(ivPoints)
@@ -237,10 +237,9 @@ EndSub:
                 If num_ > ivPoints.Count / 2 Then
                     If dist_ < iovAverage Then
                         iovAverage = dist_
-                        ' The Circle(center, radius) constructor puts the result in a plane
-                        ' parallel to world XY, so the orientation of the three-point circle
-                        ' is not kept.
-                        Circle_ = New Circle(tmpCircle.Center, tmpCircle.Radius)
+                        ' The three-point circle is kept with its own plane, so its
+                        ' orientation follows the points.
+                        Circle_ = tmpCircle
                     End If
                 End If
             Next
