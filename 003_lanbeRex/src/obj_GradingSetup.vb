@@ -430,10 +430,10 @@ Public NotInheritable Class obj_GradingSetup
             Do
                 ' Exactly one object must be picked.
                 Dim gr As GetResult = .GetMultiple(1, 1)
-                If gr <> Rhino.Input.GetResult.Object Then
-                    Exit Do
-                ElseIf gr = Rhino.Input.GetResult.Cancel Then
+                If gr = Rhino.Input.GetResult.Cancel Then
                     GoTo L3
+                ElseIf gr <> Rhino.Input.GetResult.Object Then
+                    Exit Do
                 End If
                 Exit Do
             Loop
