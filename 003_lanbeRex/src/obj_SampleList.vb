@@ -155,12 +155,11 @@ Public NotInheritable Class obj_SampleList
     End Sub
 
     ''' <summary>
-    ''' Matches on X alone and returns the first hit, so (1,2,3) and (1,5,5) share an index. A NaN X
-    ''' never matches.
+    ''' Matches with Equals, as Remove does, and returns the first hit.
     ''' </summary>
     Public Function IndexOf(ByVal item As obj_Sample) As Integer
         For ix As Integer = 0 To _objlist.Count - 1
-            If _objlist(ix).X = item.X Then Return ix
+            If _objlist(ix).Equals(item) Then Return ix
         Next
         Return -1
     End Function
