@@ -223,7 +223,7 @@ Public NotInheritable Class lib_Math
             Dim lvLastValue As Integer
 
             Do While 1 = 1
-                lvPointer = -1
+                lvPointer = 0
                 lvLastValue = Integer.MaxValue
                 ' The strict comparison takes the first occurrence of the smallest value.
                 For lvi = 0 To ivValues.Count - 1
@@ -342,7 +342,7 @@ Public NotInheritable Class lib_Math
                         Throw New Exception
                     End If
                 Else
-                    If lvi > 0 Then
+                    If lvi > 0 OrElse ivExpression.Length = 1 Then
                         Throw New Exception
                     End If
                 End If
@@ -377,7 +377,7 @@ Public NotInheritable Class lib_Math
                 If lvTemp(1) = "0" Or lvTemp(1) = "1" Or lvTemp(1) = "2" Then
                     iovValue = CDbl(lvTemp(0))
                 ElseIf lvTemp(1) = "8" Or lvTemp(1) = "9" Then
-                    iovValue = CDbl(lvTemp(0)) + 1
+                    iovValue = CDbl(lvTemp(0)) + If(lvTemp(0).StartsWith("-"), -1, 1)
                 Else
                     ' The value is built as "." text and parsed with the invariant culture,
                     ' because CDbl would read the current culture's separator.
