@@ -42,13 +42,14 @@ Err:
             Dim request As System.Net.WebRequest = WebRequest.Create(ivRemoteFileURL)
             request.Method = "HEAD"
             request.Timeout = ivTimeout
-            Dim Response = CType(request.GetResponse(), System.Net.HttpWebResponse)
+            Using Response = CType(request.GetResponse(), System.Net.HttpWebResponse)
 
             If Response.StatusCode.ToString = "OK" Then
                 Return True
             Else
                 Return False
             End If
+            End Using
 
         Catch ex As Exception
         End Try
@@ -65,7 +66,7 @@ Err:
             If String.IsNullOrWhiteSpace(ivRemoteFile) Then GoTo Err
             If Not NetworkPing() Then Return eDownloadResult.NoConnection
 
-            Dim lvProcess As New Process
+            Using lvProcess As New Process
             ' Runs this same executable as the helper, which must print an eDownloadResult value
             ' as its only output. Path.Combine keeps the helper's own folder as its base folder
             ' under Mono too, where its libraries are found.
@@ -97,6 +98,7 @@ Err:
             End If
 
             Return lvDownloadResult
+            End Using
 
         Catch ex As Exception
         End Try
