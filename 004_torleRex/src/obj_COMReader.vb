@@ -19,14 +19,18 @@ Partial Public NotInheritable Class obj_COMReader
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
-        Me._PortObject.Close()
-        Me._PortObject.Dispose()
-
-        If _bk.IsBusy Then
-            _bk.CancelAsync()
-            Thread.Sleep(500)
+        If Me._PortObject IsNot Nothing Then
+            Me._PortObject.Close()
+            Me._PortObject.Dispose()
         End If
-        _bk.Dispose()
+
+        If _bk IsNot Nothing Then
+            If _bk.IsBusy Then
+                _bk.CancelAsync()
+                Thread.Sleep(500)
+            End If
+            _bk.Dispose()
+        End If
 
 
         GC.SuppressFinalize(Me)
@@ -117,7 +121,7 @@ GoES:
 
             RaiseEvent OnDataReceived()
         Catch ex As Exception
-
+            RaiseEvent OnDataError(ex.Message)
         End Try
     End Sub
 
