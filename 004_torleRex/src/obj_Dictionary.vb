@@ -193,11 +193,10 @@ Public NotInheritable Class obj_Dictionary
                 FileContent = StreamReader.ReadToEnd
                 StreamReader.Dispose()
                 ''split te content by lines
-                Lines = FileContent.Split(CChar(NewLine))
-                ' The split above uses only the first character of NewLine, the carriage
-                ' return. The line feed left at the start of each following line is removed by
-                ' the Trim below. Fewer than two lines leaves no room for a header and an
-                ' entry.
+                Lines = FileContent.Split(New Char() {ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
+                ' The split above accepts carriage return, line feed or both as line endings,
+                ' and drops the empty pieces between them. Fewer than two lines leaves no room
+                ' for a header and an entry.
                 If Lines Is Nothing OrElse Lines.Length < 2 Then
                     Throw New Exception("Dictionary file invalid header.")
                 End If
@@ -210,7 +209,7 @@ Public NotInheritable Class obj_Dictionary
                 LineContent = Nothing
                 For I = 0 To Lines.Length - 1
                     ' Lines starting with // or ' are comments. The first other line is taken
-                    ' as the header, so a blank line before the header ends in the invalid
+                    ' as the header, so a line of spaces before the header ends in the invalid
                     ' header error.
                     If Not (Lines(I).StartsWith("//") Or Lines(I).StartsWith("'")) Then
                         'split the content and look for the column header that's OK
