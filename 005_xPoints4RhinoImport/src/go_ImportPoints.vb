@@ -118,7 +118,9 @@ Module go_ImportPoints
                         If Not String.IsNullOrWhiteSpace(ivCP.StartDelimiter) Then
                             If mStringBuffer.IndexOf(ivCP.StartDelimiter) >= 0 Then
                                 If mBufferReadLines Then
-                                    AddToList(mStringBuffer, mCoordinatesContent_List)
+                                    Dim mPrevRecord As String = mStringBuffer.Substring(0, mStringBuffer.IndexOf(ivCP.StartDelimiter))
+                                    AddToList(mPrevRecord, mCoordinatesContent_List)
+                                    mStringBuffer = mStringBuffer.Substring(mStringBuffer.IndexOf(ivCP.StartDelimiter))
                                 End If
 
                                 mBufferReadLines = True
@@ -397,10 +399,11 @@ Module go_ImportPoints
                     Next
                 ElseIf ivCP.OutputObject = 4 Then
                     ' CreateInterpolatedCurve returns Nothing when the points cannot be
-                    ' interpolated. Duplicate then throws and the outer Catch ends the import,
-                    ' leaving earlier groups in the document.
+                    ' interpolated. The group then adds no curve.
                     mCrvLast = Curve.CreateInterpolatedCurve(mPoint3dList, 3)
-                    mGeometry.Add(mCrvLast.Duplicate)
+                    If Not mCrvLast Is Nothing Then
+                        mGeometry.Add(mCrvLast.Duplicate)
+                    End If
                 End If
 
                 If mHasNormal Then
