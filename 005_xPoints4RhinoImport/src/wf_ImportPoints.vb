@@ -395,6 +395,8 @@ FINE:
 
     Private Sub Menu_ShowData()
 
+        Dim Loaded As Boolean = False
+
         Try
             _IsUpdating = True
 
@@ -444,6 +446,7 @@ FINE:
             DecimalTryParse(_d.HairSize, Me.numHairSize.Value)
             Me.tbLayerNormals.Text = _d.LayerNormals
             Me.tbLayerThickness.Text = _d.LayerThickness
+            Loaded = True
 
         Catch ex As Exception
 
@@ -454,6 +457,14 @@ FINE:
         ' Cleared before the check so Menu_CheckData runs instead of returning at its guard. This
         ' also happens after a failed load.
         _IsUpdating = False
+
+        ' After a failed load the controls past the failing field still hold earlier values, so
+        ' they are not copied into _d and confirming stays blocked.
+        If Not Loaded Then
+            Me.tsmiTemplatesSaveAs.Enabled = False
+            Me.btOK.Enabled = False
+            Exit Sub
+        End If
 
         Menu_CheckData()
 
