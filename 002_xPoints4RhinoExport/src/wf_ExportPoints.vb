@@ -320,6 +320,8 @@ FINE:
 
     Private Sub Menu_ShowData()
 
+        Dim Loaded As Boolean = False
+
         Try
             _IsUpdating = True
 
@@ -339,6 +341,7 @@ FINE:
             Me.tbLayerNormals.Text = _d.LayerNormals
             Me.tbLayerThickness.Text = _d.LayerThickness
             Me.tbLayerMagnet.Text = _d.LayerMagnet
+            Loaded = True
 
         Catch ex As Exception
 
@@ -347,6 +350,14 @@ FINE:
         End Try
 
         _IsUpdating = False
+
+        ' After a failed load the controls past the failing field still hold earlier values, so
+        ' they are not copied into _d and confirming stays blocked.
+        If Not Loaded Then
+            Me.tsmiTemplatesSaveAs.Enabled = False
+            Me.btOK.Enabled = False
+            Exit Sub
+        End If
 
         Menu_CheckData()
 
