@@ -131,6 +131,14 @@ Public Class ImportTests
                                lvCP.EndDelimiter = ")"
                            End Sub))
         Assert.Equal({"1 2 3", "4 5 6"}, Vertices(Objects().Single()))
+
+        RhinoDoc.ActiveDoc = New RhinoDoc()
+        Assert.Null(Import("(X1 Y2 Z3" & vbLf & "(X4 Y5 Z6" & vbLf & vbLf,
+                           Sub(lvCP)
+                               lvCP.Format = cp_IOPoints.eDataFormat.Explicit
+                               lvCP.StartDelimiter = "("
+                           End Sub))
+        Assert.Equal({"1 2 3", "4 5 6"}, Vertices(Objects().Single()))
     End Sub
 
     <Fact>
@@ -149,6 +157,14 @@ Public Class ImportTests
         Dim lvCurve As Curve = CType(Objects().Single().Geometry, Curve)
         Assert.Equal("0 0 0", Text(lvCurve.PointAtStart))
         Assert.Equal("1 1 0", Text(lvCurve.PointAtEnd))
+
+        RhinoDoc.ActiveDoc = New RhinoDoc()
+        Assert.Null(Import("5,5,5" & vbLf & "NEXT" & vbLf & lvText,
+                           Sub(lvCP)
+                               XYZOnly(lvCP).OutputObject = cp_IOPoints.eOutputObject.Curve
+                               lvCP.GeometryBreak = "NEXT"
+                           End Sub))
+        Assert.Equal("1 1 0", Text(CType(Objects().Single().Geometry, Curve).PointAtEnd))
     End Sub
 
     <Fact>
