@@ -291,6 +291,12 @@ Public Class ImportTests
             Assert.Equal({"END", "A", "4", "0.0500"}, {lvForm.tbHeaderEnd.Text, lvForm.tbExplicitValuesX.Text, lvForm.numColumnValuesI.Text, lvForm.numTolerance.Text})
             Assert.Equal(0.05, lvForm.Data.Tolerance, 6)
             Assert.Equal({";", "#"}, lvForm.Data.LinesToIgnore.Cast(Of String))
+
+            File.WriteAllText(lvTemplate, System.Text.RegularExpressions.Regex.Replace(File.ReadAllText(lvTemplate), "<Tolerance>[^<]*", "<Tolerance>0.00000000000000000001"))
+            AnswerDialog(Of Form)(Sub() AnswerFileDialog(Sub() lvForm.tsmiTemplatesOpen.PerformClick(), lvTemplate),
+                                  Sub(lvMessage) lvMessage.Close(),
+                                  Function(lvMessage) lvMessage.GetType().DeclaringType Is GetType(MessageBox))
+            Assert.False(lvForm.btOK.Enabled)
             lvForm.Close()
         End Using
         File.Delete(lvTemplate)
