@@ -41,7 +41,7 @@ Module go_ImportPoints
             Dim mPoint As Rhino.Geometry.Point
             Dim mCoordinatesContent_List As Generic.List(Of String)
             Dim mLastPrgBarUpdate As DateTime = Now
-            Dim mMilimetersMeters, mMilimetersMetersRhino As Double
+            Dim mMetersPerFileUnit, mMetersPerModelUnit As Double
             Dim mPointLast As lanbeRex.XYZIJKD
 
             ' Must be set before any AddToList call, which trims with this module-level field.
@@ -75,10 +75,10 @@ Module go_ImportPoints
             Dim mStringBuffer As String = Nothing
 
             ' When HeaderEnd is set, every line is skipped until one contains it.
-            Dim mFinID As Boolean = True
+            Dim mHeaderPassed As Boolean = True
 
             If Not String.IsNullOrWhiteSpace(ivCP.HeaderEnd) Then
-                mFinID = False
+                mHeaderPassed = False
             End If
 
             For mFor As Integer = 0 To mCoordinatesContent.Length - 1
@@ -96,10 +96,10 @@ Module go_ImportPoints
                 End If
 
                 ' The line holding HeaderEnd is itself skipped; data starts on the next line.
-                If mFinID = False Then
+                If mHeaderPassed = False Then
                     'Is starting line of geometry data
                     If mCoordinatesContent(mFor).IndexOf(ivCP.HeaderEnd) >= 0 Then
-                        mFinID = True
+                        mHeaderPassed = True
                     End If
                 Else
                     ' A blank or ignored line closes any open record, so its buffered text is
@@ -249,19 +249,19 @@ Module go_ImportPoints
             End If
 
             'Change Units
-            mMilimetersMeters = RhinoMath.MetersPerUnit(ivCP.UnitsCoordinates)
-            mMilimetersMetersRhino = RhinoMath.MetersPerUnit(RhinoDoc.ActiveDoc.ModelUnitSystem)
+            mMetersPerFileUnit = RhinoMath.MetersPerUnit(ivCP.UnitsCoordinates)
+            mMetersPerModelUnit = RhinoMath.MetersPerUnit(RhinoDoc.ActiveDoc.ModelUnitSystem)
 
             ' The factor is meters per file unit divided by meters per model unit. A file in
             ' millimeters (0.001) read into a meter model (1) gives 0.001, so 1500 becomes 1.5.
             ' Only X, Y and Z are scaled; direction and thickness keep the file's numbers. Scaling
             ' comes before the translation, so Transladation is in model units.
-            If mMilimetersMeters <> mMilimetersMetersRhino Then
+            If mMetersPerFileUnit <> mMetersPerModelUnit Then
                 For mFor As Integer = 0 To mNewGeometry.Count - 1
                     For mFor2 As Integer = 0 To mNewGeometry(mFor).Count - 1
-                        mPnt3d.X = mNewGeometry(mFor)(mFor2).X * (mMilimetersMeters / mMilimetersMetersRhino)
-                        mPnt3d.Y = mNewGeometry(mFor)(mFor2).Y * (mMilimetersMeters / mMilimetersMetersRhino)
-                        mPnt3d.Z = mNewGeometry(mFor)(mFor2).Z * (mMilimetersMeters / mMilimetersMetersRhino)
+                        mPnt3d.X = mNewGeometry(mFor)(mFor2).X * (mMetersPerFileUnit / mMetersPerModelUnit)
+                        mPnt3d.Y = mNewGeometry(mFor)(mFor2).Y * (mMetersPerFileUnit / mMetersPerModelUnit)
+                        mPnt3d.Z = mNewGeometry(mFor)(mFor2).Z * (mMetersPerFileUnit / mMetersPerModelUnit)
 
                         mNewGeometry(mFor)(mFor2).X = mPnt3d.X
                         mNewGeometry(mFor)(mFor2).Y = mPnt3d.Y
@@ -844,7 +844,7 @@ ExitErr:
             Dim mIsNegative As Boolean = False
             Dim mNumericStarted As Boolean = False
 
-            Dim mDecimalPart As Integer = torleRex.lib_Convert.toASCII(ivDecimalSeparator)
+            Dim mDecimalSeparatorCode As Integer = torleRex.lib_Convert.toASCII(ivDecimalSeparator)
 
             ivValue.Trim()
 
@@ -868,7 +868,7 @@ ExitErr:
                         End If
                     ' A second separator ends the number. A leading one gets a 0, so ".5" becomes
                     ' "0.5".
-                    Case mDecimalPart
+                    Case mDecimalSeparatorCode
                         'é separador decimal
                         If Not mStringNumeric Is Nothing AndAlso
                             mStringNumeric.IndexOf(ivDecimalSeparator) >= 0 Then
