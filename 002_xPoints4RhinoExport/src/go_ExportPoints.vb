@@ -195,7 +195,7 @@ ReturnFalse:
             Dim xMesh As Rhino.Geometry.Mesh
             Dim xExtrusion As Rhino.Geometry.Extrusion
             Dim xola_Translation As Rhino.Geometry.Transform
-            Dim xrot_Translation As Rhino.Geometry.Transform
+            Dim xRotation As Rhino.Geometry.Transform
 
             Dim xrot_CombinePlane As Rhino.Geometry.Plane
             Dim xNormal As Vector3d
@@ -571,20 +571,20 @@ ReturnFalse:
                         xPlanesFromObject.Add(xObjsInfo(xC)(xP).PlaneOnObject)
                     Next
 
-                    Dim xErrorIndexes As List(Of Point3d) = Nothing
+                    Dim xErrorPoints As List(Of Point3d) = Nothing
                     Dim xPlanes_Unified As List(Of Plane)
                     ' All planes of one object go in together, because NormalsUnify returns one
                     ' plane per input plane.
-                    xPlanes_Unified = lib_3D.NormalsUnify(xPlanesFromObject, xBreps, xMeshes, MyPlugin.Tolerance, xErrorIndexes, ivCP.MagnetObjs)
+                    xPlanes_Unified = lib_3D.NormalsUnify(xPlanesFromObject, xBreps, xMeshes, MyPlugin.Tolerance, xErrorPoints, ivCP.MagnetObjs)
 
                     ' A missing result or a count mismatch leaves the whole object's planes as
                     ' they were and counts one failure.
                     If xPlanes_Unified Is Nothing OrElse xPlanes_Unified.Count <> xObjsInfo(xC).Count Then
                         xUnifyErrors += 1
                     Else
-                        If xErrorIndexes IsNot Nothing AndAlso xErrorIndexes.Count > 0 Then
-                            For xK = 0 To xErrorIndexes.Count - 1
-                                xErrors_NormalIJK.Add(xErrorIndexes(xK))
+                        If xErrorPoints IsNot Nothing AndAlso xErrorPoints.Count > 0 Then
+                            For xK = 0 To xErrorPoints.Count - 1
+                                xErrors_NormalIJK.Add(xErrorPoints(xK))
                             Next
                         End If
                         ' Only planes flagged as coming from a 3D object are replaced. Planes from
@@ -667,7 +667,7 @@ ReturnFalse:
 
                         '//////////////////////////////
                         '//////// ROTATE ON NORMAL
-                        xrot_Translation = Rhino.Geometry.Transform.Unset
+                        xRotation = Rhino.Geometry.Transform.Unset
                         If (ivCP.Rotation3D.X <> 0) Or (ivCP.Rotation3D.Y <> 0) Or (ivCP.Rotation3D.Z <> 0) Then
                             ' A reference plane is turned about world X, then Y, then Z. The
                             ' inverse of WorldXY-to-that-plane is then applied to the point's
@@ -696,10 +696,10 @@ ReturnFalse:
                             End If
 
                             Dim xTransMatrix As Rhino.Geometry.Transform = Rhino.Geometry.Transform.PlaneToPlane(Rhino.Geometry.Plane.WorldXY, xrot_CombinePlane)
-                            xTransMatrix.TryGetInverse(xrot_Translation)
-                            If xrot_Translation.IsValid Then
+                            xTransMatrix.TryGetInverse(xRotation)
+                            If xRotation.IsValid Then
                                 Dim xPlaneOnObject As Rhino.Geometry.Plane = xObjsInfo(xI)(xJ).PlaneOnObject
-                                xPlaneOnObject.Transform(xrot_Translation)
+                                xPlaneOnObject.Transform(xRotation)
                                 xObjsInfo(xI)(xJ).PlaneOnObject = xPlaneOnObject
                             End If
 
@@ -823,10 +823,10 @@ ReturnFalse:
             xrot_CombinePlane = Rhino.Geometry.Plane.WorldXY
             Dim xrot_Tx As Rhino.Geometry.Transform = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.Z), Rhino.Geometry.Vector3d.ZAxis, Point3d.Origin)
             xola_Translation = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.Y), Rhino.Geometry.Vector3d.YAxis, Point3d.Origin)
-            xrot_Translation = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.X), Rhino.Geometry.Vector3d.XAxis, Point3d.Origin)
+            xRotation = Rhino.Geometry.Transform.Rotation(Rhino.RhinoMath.ToRadians(ivCP.Rotation3D.X), Rhino.Geometry.Vector3d.XAxis, Point3d.Origin)
             ' Transforms compose right to left, so X is applied first, then Y, then Z, matching
             ' the order used per point.
-            Dim xtx As Rhino.Geometry.Transform = xrot_Tx * xola_Translation * xrot_Translation
+            Dim xtx As Rhino.Geometry.Transform = xrot_Tx * xola_Translation * xRotation
             xrot_CombinePlane.Transform(xtx)
             xNormal = xrot_CombinePlane.Normal
             xNormal.Unitize()
@@ -1084,7 +1084,7 @@ ReturnError:
             Dim xBrep As Rhino.Geometry.Brep
             Dim xObjLayer As Rhino.DocObjects.Layer
             Dim xObjNormalCount As Integer = 0
-            Dim xObjSrfsCount As Integer = 0
+            Dim xMagnetMeshCount As Integer = 0
             Dim xErrorObjsCount As Integer = 0
             For xObjI = 0 To ivCP.Objects.Count - 1
                 xObjLayer = RhinoDoc.ActiveDoc.Layers(ivCP.Objects(xObjI).Attributes.LayerIndex)
@@ -1103,7 +1103,7 @@ ReturnError:
                     ElseIf xObjLayer.FullPath.ToLower.IndexOf(ivCP.LayerMagnet.ToLower) >= 0 Then
                         xBrep = Nothing
                         If ivCP.Objects(xObjI).ObjectType = ObjectType.Mesh Then
-                            xObjSrfsCount += 1
+                            xMagnetMeshCount += 1
                         ElseIf ivCP.Objects(xObjI).ObjectType = ObjectType.Brep Then
                             xBrep = lib_Cast.Brep(ivCP.Objects(xObjI))
                         ElseIf ivCP.Objects(xObjI).ObjectType = ObjectType.Surface Then
@@ -1163,7 +1163,7 @@ ReturnError:
             End If
 
 
-            If xObjSrfsCount > 0 Then
+            If xMagnetMeshCount > 0 Then
                 xMsg = MyPlugin.d.Get("Mesh objects are not supported for normals magnets.")
                 RhinoApp.WriteLine(xMsg)
             End If
