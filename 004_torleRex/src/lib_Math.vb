@@ -400,7 +400,7 @@ Public NotInheritable Class lib_Math
     ''' </summary>
     Public Shared Function ColorEquals(ivColor1 As Color, ivColor2 As Color, ivTolerance As Double, ivIgnoreAlphaChannel As Boolean) As Boolean
         Dim lvDifference As Int16
-        Dim lvMaxAdress As Int16
+        Dim lvMaxDifference As Int16
         Try
             If ivColor1.IsEmpty Then
                 Throw New Exception
@@ -413,9 +413,9 @@ Public NotInheritable Class lib_Math
             lvDifference += Math.Abs(CShort(ivColor1.B) - CShort(ivColor2.B))
 
             If ivIgnoreAlphaChannel = True Then
-                lvMaxAdress = 768 - 3
+                lvMaxDifference = 768 - 3
             Else
-                lvMaxAdress = 1024 - 4
+                lvMaxDifference = 1024 - 4
                 lvDifference += Math.Abs(CShort(ivColor1.A) - CShort(ivColor2.A))
             End If
 
@@ -426,7 +426,7 @@ Public NotInheritable Class lib_Math
                 Throw New Exception
             End If
 
-            Return (lvDifference / lvMaxAdress) * 100 <= ivTolerance
+            Return (lvDifference / lvMaxDifference) * 100 <= ivTolerance
         Catch ex As Exception
             'ignore
         End Try
