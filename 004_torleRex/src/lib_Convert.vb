@@ -277,7 +277,7 @@ Public NotInheritable Class lib_Convert
             If ivChar.Length <> 1 Then
                 Throw New Exception
             End If
-            Return CInt(Convert.ToString(Asc(ivChar)))
+            Return Asc(ivChar)
         Catch ex As Exception
             'ignore
         End Try

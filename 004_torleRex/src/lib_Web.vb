@@ -279,7 +279,6 @@ Err:
         Try
 
             Dim sizes() As String = {"Bytes", "KB", "MB", "GB", "TB", "PB", "EB", "ZB", "YB"}
-            ivBytes = CType(ivBytes, Double)
             ' Picks the largest unit not above the value, e.g. 1536 gives "1.50 KB"; values below
             ' 1 return Nothing.
             For i As Integer = UBound(sizes) To 0 Step -1

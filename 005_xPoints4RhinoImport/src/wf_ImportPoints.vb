@@ -623,7 +623,7 @@ FINE:
 
                 ' ChrW takes the value as a Unicode code point, so 200 shows "È" whatever the
                 ' system code page is.
-                Me.tbColumnSplitter.Text = CChar(ChrW(CInt(numColumnSplitter.Value)))
+                Me.tbColumnSplitter.Text = ChrW(CInt(numColumnSplitter.Value))
 
             End If
 
