@@ -381,23 +381,23 @@ Module go_ImportPoints
                 ' 1 builds a polyline, 2 one line per consecutive pair (n points give n - 1
                 ' lines), 3 separate points, 4 a degree-3 interpolated curve. Any other value adds
                 ' no geometry, but markers are still drawn.
-                If ivCP.OutputObject = 1 Then
+                If ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Polyline Then
                     mCrvLast = lanbeRex.lib_Cast.Curve(New Polyline(mPoint3dList))
 
                     mGeometry.Add(mCrvLast.Duplicate)
-                ElseIf ivCP.OutputObject = 2 Then
+                ElseIf ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Lines Then
                     For mFor2 As Integer = 0 To mPoint3dList.Count - 2
                         mLine = New Line(mPoint3dList(mFor2), mPoint3dList(mFor2 + 1))
 
                         mGeometry.Add(mLine.ToNurbsCurve)
                     Next
-                ElseIf ivCP.OutputObject = 3 Then
+                ElseIf ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Points Then
                     For mFor2 As Integer = 0 To mPoint3dList.Count - 1
                         mPoint = New Rhino.Geometry.Point(mPoint3dList(mFor2))
 
                         mGeometry.Add(mPoint.Duplicate)
                     Next
-                ElseIf ivCP.OutputObject = 4 Then
+                ElseIf ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Curve Then
                     ' CreateInterpolatedCurve returns Nothing when the points cannot be
                     ' interpolated. The group then adds no curve.
                     mCrvLast = Curve.CreateInterpolatedCurve(mPoint3dList, 3)
@@ -416,7 +416,7 @@ Module go_ImportPoints
                         For mFor2 As Integer = 0 To mVctNormals.Count - 1
                             ' UnitsDirection 1 treats the values as a normal vector. 2 and 3 treat
                             ' them as ZYZ or ZYX rotation angles.
-                            If ivCP.UnitsDirection = 1 Then
+                            If ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.IJK Then
                                 mPlaneNew = New Plane(mPoint3dList(mFor2), CType(mVctNormals(mFor2), Vector3d))
                                 mPlaneList.Add(mPlaneNew)
                             Else
@@ -425,11 +425,11 @@ Module go_ImportPoints
                                                                 mPoint3dList(mFor2).Y,
                                                                 mPoint3dList(mFor2).Z)
 
-                                If ivCP.UnitsDirection = 2 Then
+                                If ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.EulerAngles Then
                                     ' AngleType 2 means degrees; otherwise the values are used as
                                     ' radians. X, Y and Z of the stored value are the first,
                                     ' second and third angle.
-                                    If ivCP.AngleType = 2 Then
+                                    If ivCP.AngleType = xPoints4Rhino_Common.cp_IOPoints.eAngleType.Degrees Then
                                         Dim mZRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).X)
                                         Dim mYRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Y)
                                         Dim mXRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Z)
@@ -442,8 +442,8 @@ Module go_ImportPoints
                                     End If
 
                                     mPlaneNew.Transform(mTransfBack)
-                                ElseIf ivCP.UnitsDirection = 3 Then
-                                    If ivCP.AngleType = 2 Then
+                                ElseIf ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.TaitBryan Then
+                                    If ivCP.AngleType = xPoints4Rhino_Common.cp_IOPoints.eAngleType.Degrees Then
                                         Dim mZAxisRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).X)
                                         Dim mYAxisRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Y)
                                         Dim mXAxisRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Z)
@@ -519,7 +519,7 @@ Module go_ImportPoints
 
                         RhinoDoc.ActiveDoc.Objects.AddLine(mLine, mAtts)
 
-                        If ivCP.UnitsDirection = 2 Or ivCP.UnitsDirection = 3 Then
+                        If ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.EulerAngles Or ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.TaitBryan Then
                             mLine = New Line(mPlaneList(mFor2).Origin,
                                              mPlaneList(mFor2).XAxis,
                                              ivCP.HairSize)
