@@ -41,7 +41,7 @@ Module go_ImportPoints
             Dim mPoint As Rhino.Geometry.Point
             Dim mCoordinatesContent_List As Generic.List(Of String)
             Dim mLastPrgBarUpdate As DateTime = Now
-            Dim mMilimetersMeters, mMilimetersMetersRhino As Double
+            Dim mMetersPerFileUnit, mMetersPerModelUnit As Double
             Dim mPointLast As lanbeRex.XYZIJKD
 
             ' Must be set before any AddToList call, which trims with this module-level field.
@@ -75,10 +75,10 @@ Module go_ImportPoints
             Dim mStringBuffer As String = Nothing
 
             ' When HeaderEnd is set, every line is skipped until one contains it.
-            Dim mFinID As Boolean = True
+            Dim mHeaderPassed As Boolean = True
 
             If Not String.IsNullOrWhiteSpace(ivCP.HeaderEnd) Then
-                mFinID = False
+                mHeaderPassed = False
             End If
 
             For mFor As Integer = 0 To mCoordinatesContent.Length - 1
@@ -96,10 +96,10 @@ Module go_ImportPoints
                 End If
 
                 ' The line holding HeaderEnd is itself skipped; data starts on the next line.
-                If mFinID = False Then
+                If mHeaderPassed = False Then
                     'Is starting line of geometry data
                     If mCoordinatesContent(mFor).IndexOf(ivCP.HeaderEnd) >= 0 Then
-                        mFinID = True
+                        mHeaderPassed = True
                     End If
                 Else
                     ' A blank or ignored line closes any open record, so its buffered text is
@@ -249,19 +249,19 @@ Module go_ImportPoints
             End If
 
             'Change Units
-            mMilimetersMeters = RhinoMath.MetersPerUnit(ivCP.UnitsCoordinates)
-            mMilimetersMetersRhino = RhinoMath.MetersPerUnit(RhinoDoc.ActiveDoc.ModelUnitSystem)
+            mMetersPerFileUnit = RhinoMath.MetersPerUnit(ivCP.UnitsCoordinates)
+            mMetersPerModelUnit = RhinoMath.MetersPerUnit(RhinoDoc.ActiveDoc.ModelUnitSystem)
 
             ' The factor is meters per file unit divided by meters per model unit. A file in
             ' millimeters (0.001) read into a meter model (1) gives 0.001, so 1500 becomes 1.5.
             ' Only X, Y and Z are scaled; direction and thickness keep the file's numbers. Scaling
             ' comes before the translation, so Transladation is in model units.
-            If mMilimetersMeters <> mMilimetersMetersRhino Then
+            If mMetersPerFileUnit <> mMetersPerModelUnit Then
                 For mFor As Integer = 0 To mNewGeometry.Count - 1
                     For mFor2 As Integer = 0 To mNewGeometry(mFor).Count - 1
-                        mPnt3d.X = mNewGeometry(mFor)(mFor2).X * (mMilimetersMeters / mMilimetersMetersRhino)
-                        mPnt3d.Y = mNewGeometry(mFor)(mFor2).Y * (mMilimetersMeters / mMilimetersMetersRhino)
-                        mPnt3d.Z = mNewGeometry(mFor)(mFor2).Z * (mMilimetersMeters / mMilimetersMetersRhino)
+                        mPnt3d.X = mNewGeometry(mFor)(mFor2).X * (mMetersPerFileUnit / mMetersPerModelUnit)
+                        mPnt3d.Y = mNewGeometry(mFor)(mFor2).Y * (mMetersPerFileUnit / mMetersPerModelUnit)
+                        mPnt3d.Z = mNewGeometry(mFor)(mFor2).Z * (mMetersPerFileUnit / mMetersPerModelUnit)
 
                         mNewGeometry(mFor)(mFor2).X = mPnt3d.X
                         mNewGeometry(mFor)(mFor2).Y = mPnt3d.Y
@@ -381,23 +381,23 @@ Module go_ImportPoints
                 ' 1 builds a polyline, 2 one line per consecutive pair (n points give n - 1
                 ' lines), 3 separate points, 4 a degree-3 interpolated curve. Any other value adds
                 ' no geometry, but markers are still drawn.
-                If ivCP.OutputObject = 1 Then
+                If ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Polyline Then
                     mCrvLast = lanbeRex.lib_Cast.Curve(New Polyline(mPoint3dList))
 
                     mGeometry.Add(mCrvLast.Duplicate)
-                ElseIf ivCP.OutputObject = 2 Then
+                ElseIf ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Lines Then
                     For mFor2 As Integer = 0 To mPoint3dList.Count - 2
                         mLine = New Line(mPoint3dList(mFor2), mPoint3dList(mFor2 + 1))
 
                         mGeometry.Add(mLine.ToNurbsCurve)
                     Next
-                ElseIf ivCP.OutputObject = 3 Then
+                ElseIf ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Points Then
                     For mFor2 As Integer = 0 To mPoint3dList.Count - 1
                         mPoint = New Rhino.Geometry.Point(mPoint3dList(mFor2))
 
                         mGeometry.Add(mPoint.Duplicate)
                     Next
-                ElseIf ivCP.OutputObject = 4 Then
+                ElseIf ivCP.OutputObject = xPoints4Rhino_Common.cp_IOPoints.eOutputObject.Curve Then
                     ' CreateInterpolatedCurve returns Nothing when the points cannot be
                     ' interpolated. The group then adds no curve.
                     mCrvLast = Curve.CreateInterpolatedCurve(mPoint3dList, 3)
@@ -416,7 +416,7 @@ Module go_ImportPoints
                         For mFor2 As Integer = 0 To mVctNormals.Count - 1
                             ' UnitsDirection 1 treats the values as a normal vector. 2 and 3 treat
                             ' them as ZYZ or ZYX rotation angles.
-                            If ivCP.UnitsDirection = 1 Then
+                            If ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.IJK Then
                                 mPlaneNew = New Plane(mPoint3dList(mFor2), CType(mVctNormals(mFor2), Vector3d))
                                 mPlaneList.Add(mPlaneNew)
                             Else
@@ -425,11 +425,11 @@ Module go_ImportPoints
                                                                 mPoint3dList(mFor2).Y,
                                                                 mPoint3dList(mFor2).Z)
 
-                                If ivCP.UnitsDirection = 2 Then
+                                If ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.EulerAngles Then
                                     ' AngleType 2 means degrees; otherwise the values are used as
                                     ' radians. X, Y and Z of the stored value are the first,
                                     ' second and third angle.
-                                    If ivCP.AngleType = 2 Then
+                                    If ivCP.AngleType = xPoints4Rhino_Common.cp_IOPoints.eAngleType.Degrees Then
                                         Dim mZRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).X)
                                         Dim mYRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Y)
                                         Dim mXRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Z)
@@ -442,8 +442,8 @@ Module go_ImportPoints
                                     End If
 
                                     mPlaneNew.Transform(mTransfBack)
-                                ElseIf ivCP.UnitsDirection = 3 Then
-                                    If ivCP.AngleType = 2 Then
+                                ElseIf ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.TaitBryan Then
+                                    If ivCP.AngleType = xPoints4Rhino_Common.cp_IOPoints.eAngleType.Degrees Then
                                         Dim mZAxisRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).X)
                                         Dim mYAxisRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Y)
                                         Dim mXAxisRotation_Radians As Double = RhinoMath.ToRadians(mVctNormals(mFor2).Z)
@@ -519,7 +519,7 @@ Module go_ImportPoints
 
                         RhinoDoc.ActiveDoc.Objects.AddLine(mLine, mAtts)
 
-                        If ivCP.UnitsDirection = 2 Or ivCP.UnitsDirection = 3 Then
+                        If ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.EulerAngles Or ivCP.UnitsDirection = xPoints4Rhino_Common.cp_IOPoints.eUnitsDirection.TaitBryan Then
                             mLine = New Line(mPlaneList(mFor2).Origin,
                                              mPlaneList(mFor2).XAxis,
                                              ivCP.HairSize)
@@ -844,7 +844,7 @@ ExitErr:
             Dim mIsNegative As Boolean = False
             Dim mNumericStarted As Boolean = False
 
-            Dim mDecimalPart As Integer = torleRex.lib_Convert.toASCII(ivDecimalSeparator)
+            Dim mDecimalSeparatorCode As Integer = torleRex.lib_Convert.toASCII(ivDecimalSeparator)
 
             ivValue.Trim()
 
@@ -868,7 +868,7 @@ ExitErr:
                         End If
                     ' A second separator ends the number. A leading one gets a 0, so ".5" becomes
                     ' "0.5".
-                    Case mDecimalPart
+                    Case mDecimalSeparatorCode
                         'é separador decimal
                         If Not mStringNumeric Is Nothing AndAlso
                             mStringNumeric.IndexOf(ivDecimalSeparator) >= 0 Then
