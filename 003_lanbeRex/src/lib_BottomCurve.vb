@@ -362,23 +362,23 @@ ErrorHandler:
 
             Dim result As Boolean
 
-            Dim crate As Line
-            Dim hline As Line
+            Dim heelAxisLine As Line
+            Dim opticalAxisLine As Line
 
             ' Both axes are computed on nCurve, which is already in WorldXY. Each helper maps its
             ' result back to its own input, so both lines share nCurve's frame.
-            result = HeelAxis(nCurve, crate, ivTolerance, ivToleranceAngle)
+            result = HeelAxis(nCurve, heelAxisLine, ivTolerance, ivToleranceAngle)
             If Not result Then
                 Exit Function
             End If
 
-            result = OpticalAxis(nCurve, hline, ivTolerance, ivToleranceAngle)
+            result = OpticalAxis(nCurve, opticalAxisLine, ivTolerance, ivToleranceAngle)
             If Not result Then
                 Exit Function
             End If
 
             ' The two finite axis lines must cross exactly once within their spans.
-            crvInt = Intersection.CurveCurve(crate.ToNurbsCurve, hline.ToNurbsCurve, ivTolerance, ivTolerance)
+            crvInt = Intersection.CurveCurve(heelAxisLine.ToNurbsCurve, opticalAxisLine.ToNurbsCurve, ivTolerance, ivTolerance)
 
             Dim ptList1 As List(Of Point3d) = lib_BottomCurve.GetIntersectPoints(crvInt, ivTolerance)
             If ptList1 Is Nothing OrElse ptList1.Count <> 1 Then
@@ -390,7 +390,7 @@ ErrorHandler:
 
             ' The line from ip1 to the midpoint between the two To ends runs between the heel and
             ' optical axes. Which end is To follows each helper's intersection order.
-            Dim MXLine = New Line(hline.To, crate.To)
+            Dim MXLine = New Line(opticalAxisLine.To, heelAxisLine.To)
 
             maxminXLine = New Line(ip1, MidPoint(MXLine))
 
@@ -404,8 +404,8 @@ ErrorHandler:
             ' that they stay consistent.
             trfReg = Transform.Rotation(maxminXLine.Direction, Vector3d.XAxis, Point3d.Origin)
             nCurve.Transform(trfReg)
-            crate.Transform(trfReg)
-            hline.Transform(trfReg)
+            heelAxisLine.Transform(trfReg)
+            opticalAxisLine.Transform(trfReg)
             ip1.Transform(trfReg)
             maxminXLine.Transform(trfReg)
             planeTmp.Transform(trfReg)
@@ -756,8 +756,8 @@ ErrorHandler:
             ElseIf nCurve.IsPolyline Then
                 Dim Polyline As Rhino.Geometry.Polyline = Nothing
                 Dim nSegment() As Line
-                Dim bodsa As Double
-                Dim bodsb As Double
+                Dim sideDiff02 As Double
+                Dim sideDiff13 As Double
 
                 nCurve.TryGetPolyline(Polyline)
 
@@ -769,20 +769,20 @@ ErrorHandler:
                 ' direction. Other polylines fall through to the general path.
                 If nSegment.Length = 4 Then
 
-                    bodsa = nSegment(0).Length - nSegment(2).Length
+                    sideDiff02 = nSegment(0).Length - nSegment(2).Length
 
-                    If bodsa < 0 Then
-                        bodsa = -bodsa
+                    If sideDiff02 < 0 Then
+                        sideDiff02 = -sideDiff02
                     End If
-                    If bodsa > ivTolerance Then
+                    If sideDiff02 > ivTolerance Then
                         GoTo ellipseX
                     End If
-                    bodsb = nSegment(1).Length - nSegment(3).Length
+                    sideDiff13 = nSegment(1).Length - nSegment(3).Length
 
-                    If bodsb < 0 Then
-                        bodsb = -bodsb
+                    If sideDiff13 < 0 Then
+                        sideDiff13 = -sideDiff13
                     End If
-                    If bodsb > ivTolerance Then
+                    If sideDiff13 > ivTolerance Then
                         GoTo ellipseX
                     End If
 
@@ -861,33 +861,33 @@ ellipseX:
             Dim circleAR As New Circle(maxminXLine.To, chkLine.Length / 2)
 
             Dim crvInt As CurveIntersections
-            Dim aa As Double
-            Dim bb As Double
+            Dim maxminXLineParam As Double
+            Dim chkLineParam As Double
             crvInt = Intersection.CurveCurve(maxminXLine.ToNurbsCurve, circleAR.ToNurbsCurve, ivTolerance, ivTolerance)
             fipList = GetIntersectPoints(crvInt, ivTolerance)
             ' Each line must meet the circle exactly once.
             If Not fipList.Count = 1 Then
                 Exit Function
             End If
-            maxminXLine.ToNurbsCurve.ClosestPoint(fipList(0), aa)
+            maxminXLine.ToNurbsCurve.ClosestPoint(fipList(0), maxminXLineParam)
 
             crvInt = Intersection.CurveCurve(chkLine.ToNurbsCurve, circleAR.ToNurbsCurve, ivTolerance, ivTolerance)
             fipList = GetIntersectPoints(crvInt, ivTolerance)
             If Not fipList.Count = 1 Then
                 Exit Function
             End If
-            chkLine.ToNurbsCurve.ClosestPoint(fipList(0), bb)
+            chkLine.ToNurbsCurve.ClosestPoint(fipList(0), chkLineParam)
 
             Dim arc5 As Arc
 
-            Dim cc As Double = chkLine.Length / 2
+            Dim filletRadius As Double = chkLine.Length / 2
 
             ' The fillet radius grows by a tenth of chkLine per pass, starting from half of
             ' chkLine. For a chkLine of 200 the radii are 120, 140 and so on. The loop stops once
             ' either tangent point comes within half its line's length of that line's outer end.
             Do While True
-                cc = cc + (chkLine.Length / 10)
-                arc5 = Curve.CreateFillet(maxminXLine.ToNurbsCurve, chkLine.ToNurbsCurve, cc, aa, bb)
+                filletRadius = filletRadius + (chkLine.Length / 10)
+                arc5 = Curve.CreateFillet(maxminXLine.ToNurbsCurve, chkLine.ToNurbsCurve, filletRadius, maxminXLineParam, chkLineParam)
                 If Not (arc5.StartPoint.DistanceTo(maxminXLine.From) > maxminXLine.Length / 2 AndAlso arc5.EndPoint.DistanceTo(chkLine.To) > chkLine.Length / 2) Then
                     Exit Do
                 End If
@@ -910,13 +910,13 @@ ellipseX:
                 Exit Function
             End If
 
-            Dim FEXt As Curve
-            FEXt = curveSegment(0).DuplicateCurve
+            Dim extendedCurve As Curve
+            extendedCurve = curveSegment(0).DuplicateCurve
 
             ' Extension is skipped when ivExtend does not exceed the tolerance.
             If ivExtend > ivTolerance Then
 
-                FEXt = FEXt.Extend(CurveEnd.Both, ivExtend, CurveExtensionStyle.Line)
+                extendedCurve = extendedCurve.Extend(CurveEnd.Both, ivExtend, CurveExtensionStyle.Line)
 
             End If
 
@@ -925,16 +925,16 @@ ellipseX:
                 'Nothing
             ElseIf dir = eFootDirection.XReversed Then
                 Dim tr As Transform = Transform.Rotation(-Math.PI, Vector3d.ZAxis, Point3d.Origin)
-                FEXt.Transform(tr)
+                extendedCurve.Transform(tr)
             ElseIf dir = eFootDirection.Y Then
                 Dim tr As Transform = Transform.Rotation(Math.PI / 2, Vector3d.ZAxis, Point3d.Origin)
-                FEXt.Transform(tr)
+                extendedCurve.Transform(tr)
             ElseIf dir = eFootDirection.YReversed Then
                 Dim tr As Transform = Transform.Rotation(-Math.PI / 2, Vector3d.ZAxis, Point3d.Origin)
-                FEXt.Transform(tr)
+                extendedCurve.Transform(tr)
             End If
 
-            MiddleCurve = FEXt
+            MiddleCurve = extendedCurve
 
 
         Catch ex As Exception
