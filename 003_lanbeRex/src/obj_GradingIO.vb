@@ -674,10 +674,10 @@ invalid_entry:
                 _NumericCulture.Add(New Globalization.CultureInfo("pt-PT"))
             End If
 
-            Dim peV As Double
-            Dim peVi As Integer
+            Dim parsedValue As Double
+            Dim smallestWholePart As Integer
 
-            peVi = Integer.MaxValue
+            smallestWholePart = Integer.MaxValue
 
             iovResult = Double.MaxValue
 
@@ -686,13 +686,13 @@ invalid_entry:
             ' culture, invariant, keeps its reading because the test is strict.
             For ctr = 0 To _NumericCulture.Count - 1
                 Try
-                    Call torleRex.lib_Math.DoubleTryParse(ivValue, _NumericCulture(ctr), peV)
+                    Call torleRex.lib_Math.DoubleTryParse(ivValue, _NumericCulture(ctr), parsedValue)
                     ' A culture that yields NaN is skipped rather than treated as a reading.
-                    If Not Double.IsNaN(peV) Then
-                        Dim inte As Double = Math.Truncate(peV)
-                        If peVi > inte Then
-                            iovResult = peV
-                            peVi = CInt(inte)
+                    If Not Double.IsNaN(parsedValue) Then
+                        Dim wholePart As Double = Math.Truncate(parsedValue)
+                        If smallestWholePart > wholePart Then
+                            iovResult = parsedValue
+                            smallestWholePart = CInt(wholePart)
                         End If
                     End If
                 Catch ex As Exception
