@@ -702,10 +702,10 @@ Partial Public NotInheritable Class obj_CommandItem
                     Dim ivCurveEnd As CurveEnd = CurveEnd.Start
                     ' Approach works on the start of the curve, Retract on its end.
                     If Me._CommandType = eCommandType.CrvRetract Then ivCurveEnd = CurveEnd.End
-                    Dim eventArgs2 As Rhino.Geometry.CurveExtensionStyle
+                    Dim rhinoExtensionStyle As Rhino.Geometry.CurveExtensionStyle
                     ' Converts by name into RhinoCommon's style, so both enums need matching
-                    ' names; a failed parse leaves eventArgs2 at its default.
-                    Dim todial As Boolean = System.Enum.TryParse(_CurveExtensionStyle.ToString, eventArgs2)
+                    ' names; a failed parse leaves rhinoExtensionStyle at its default.
+                    Dim isParsed As Boolean = System.Enum.TryParse(_CurveExtensionStyle.ToString, rhinoExtensionStyle)
                     If iovInitialCurve.IsClosed Then
                         Dim t As Double
                         ' A closed curve has no free end, so it is opened by cutting a
@@ -720,7 +720,7 @@ Partial Public NotInheritable Class obj_CommandItem
                         End If
                     End If
 
-                    If eventArgs2 = Rhino.Geometry.CurveExtensionStyle.Line Then
+                    If rhinoExtensionStyle = Rhino.Geometry.CurveExtensionStyle.Line Then
                         ' Straight extension by Value along the end tangent.
                         iovInitialCurve = iovInitialCurve.Extend(ivCurveEnd, Me._Value, Rhino.Geometry.CurveExtensionStyle.Line)
                     Else
@@ -728,14 +728,14 @@ Partial Public NotInheritable Class obj_CommandItem
                         ' curve start along it, whatever the point's own length.
                         Dim straightPlaneForRetract As Vector3d = New Vector3d(Me._Point.Point3d.X, Me._Point.Point3d.Y, Me._Point.Point3d.Z)
                         Dim newLineForRetract As Line = New Line(iovInitialCurve.PointAtStart, straightPlaneForRetract, Me._Value)
-                        Dim curvea As Curve = iovInitialCurve.Extend(ivCurveEnd, eventArgs2, newLineForRetract.To)
+                        Dim curvea As Curve = iovInitialCurve.Extend(ivCurveEnd, rhinoExtensionStyle, newLineForRetract.To)
                         ' An extension adding more than 1.5 × Value is rejected and the opposite
                         ' direction is tried once; e.g. Value 10 allows at most 15 extra length.
                         ' If both fail the step returns False.
                         If curvea.GetLength() > iovInitialCurve.GetLength() + Me._Value * 1.5 Then
                             straightPlaneForRetract.Reverse()
                             newLineForRetract = New Line(iovInitialCurve.PointAtStart, straightPlaneForRetract, Me._Value)
-                            curvea = iovInitialCurve.Extend(ivCurveEnd, eventArgs2, newLineForRetract.To)
+                            curvea = iovInitialCurve.Extend(ivCurveEnd, rhinoExtensionStyle, newLineForRetract.To)
                             If curvea.GetLength() > iovInitialCurve.GetLength() + Me._Value * 1.5 Then
                                 Return False
                             End If
