@@ -256,32 +256,32 @@ ErrorHandler:
 	''' <returns></returns>
 	Public Function ToXML(ivDecimalResolution As Integer) As String
 		Try
-			Dim TEStringBuilder As String
+			Dim xmlText As String
 			Dim ivTypeName As String = Me.GetType.Name
-			TEStringBuilder = "<" & ivTypeName & ">" & NewLine
+			xmlText = "<" & ivTypeName & ">" & NewLine
 
 			Dim ivVariableName As String
 			' Ajoute la version de l'application dans le XML
 			ivVariableName = "Version"
 			' The version written here comes from the running application. ParseXML reads only
 			' files whose major version is 7.
-			TEStringBuilder &= "<" & ivVariableName & ">" & My.Application.Info.Version.ToString & "</" & ivVariableName & ">" & NewLine
+			xmlText &= "<" & ivVariableName & ">" & My.Application.Info.Version.ToString & "</" & ivVariableName & ">" & NewLine
 
 
 			ivVariableName = "Reference"
-			TEStringBuilder &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_Reference, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
+			xmlText &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_Reference, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
 
 			ivVariableName = "Start"
-			TEStringBuilder &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_Start, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
+			xmlText &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_Start, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
 			ivVariableName = "End"
-			TEStringBuilder &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_End, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
+			xmlText &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_End, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
 			ivVariableName = "Step"
-			TEStringBuilder &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_Step, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
+			xmlText &= "<" & ivVariableName & ">" & lib_Math.FormatNumber(_Step, ivDecimalResolution) & "</" & ivVariableName & ">" & NewLine
 
 			' Add the final closing signature
-			TEStringBuilder &= "</" & ivTypeName & ">"
+			xmlText &= "</" & ivTypeName & ">"
 
-			Return TEStringBuilder
+			Return xmlText
 
 		Catch ex As Exception
 			GoTo ErrorHandler
