@@ -463,14 +463,14 @@ Public NotInheritable Class lib_3D
             ' So instead of testing all the vertices of the sphere we just test a certain amount of planes along the x direction
 
             ' the thickness of the planes is the tenth part of the x length of the bounding box
-            Dim ivThikness As Double
+            Dim vSliceSpacing As Double
             ' Slices are a tenth of the X extent apart, and the loop skips both ends, so about
             ' nine sections are taken. Example: X from 0 to 100 gives planes at 10, 20, … 90.
-            ivThikness = (vSpsGeometryBBox.Max.X - vSpsGeometryBBox.Min.X) / 10
+            vSliceSpacing = (vSpsGeometryBBox.Max.X - vSpsGeometryBBox.Min.X) / 10
             ' the local planes to be used 
             Dim vPlaneSpsLocal As Plane
             Dim vSpsCurveList As New List(Of Point3d)
-            For vPlaneX As Double = vSpsGeometryBBox.Min.X + ivThikness To vSpsGeometryBBox.Max.X - ivThikness Step ivThikness
+            For vPlaneX As Double = vSpsGeometryBBox.Min.X + vSliceSpacing To vSpsGeometryBBox.Max.X - vSliceSpacing Step vSliceSpacing
                 ' the local plane is assigned a new origin for each step
                 vPlaneSpsLocal = New Plane(New Point3d(vPlaneX, vBoxInfSps.Min.Y, vBoxInfSps.Min.Z), Vector3d.XAxis)
 
