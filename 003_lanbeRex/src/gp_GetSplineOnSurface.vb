@@ -272,9 +272,9 @@ Public NotInheritable Class gp_GetSplineOnSurface : Inherits GetPoint
 			Dim lvPtList As List(Of Point3d) = New List(Of Point3d)
 			Dim lvOut As Point3d = Point3d.Unset
 
-			Dim lvSiftProjPoint As Point3d() = New Point3d() {ivPoint}
-			Dim lvPrjPtOn As Point3d() = Intersect.Intersection.ProjectPointsToBreps(_3DObjs_Breps, lvSiftProjPoint, ivPlane.Normal, _Tolerance)
-			Dim lvPrjPtOn2 As Point3d() = Intersect.Intersection.ProjectPointsToMeshes(_3DObjs_Meshes, lvSiftProjPoint, ivPlane.Normal, _Tolerance)
+			Dim lvPointsToProject As Point3d() = New Point3d() {ivPoint}
+			Dim lvPrjPtOn As Point3d() = Intersect.Intersection.ProjectPointsToBreps(_3DObjs_Breps, lvPointsToProject, ivPlane.Normal, _Tolerance)
+			Dim lvPrjPtOn2 As Point3d() = Intersect.Intersection.ProjectPointsToMeshes(_3DObjs_Meshes, lvPointsToProject, ivPlane.Normal, _Tolerance)
 
 			If lvPrjPtOn IsNot Nothing Then
 				If lvPrjPtOn.Length > 0 Then
@@ -390,9 +390,9 @@ Public NotInheritable Class gp_GetSplineOnSurface : Inherits GetPoint
 									If lvBestCrv Is Nothing Then
 										lvBestCrv = lvCrvList(i).DuplicateCurve
 									Else
-										Dim lvDum1 As Double = Math.Abs(lvCrvList(i).GetLength() - lvCrvSpline.GetLength())
-										Dim lvDum2 As Double = Math.Abs(lvBestCrv.GetLength() - lvCrvSpline.GetLength())
-										If lvDum2 > lvDum1 Then
+										Dim lvCandidateLengthDiff As Double = Math.Abs(lvCrvList(i).GetLength() - lvCrvSpline.GetLength())
+										Dim lvBestLengthDiff As Double = Math.Abs(lvBestCrv.GetLength() - lvCrvSpline.GetLength())
+										If lvBestLengthDiff > lvCandidateLengthDiff Then
 											lvBestCrv = lvCrvList(i).DuplicateCurve
 										End If
 									End If
