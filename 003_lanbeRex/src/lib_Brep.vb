@@ -459,24 +459,24 @@ Public Class lib_Brep
                     Rhino.Geometry.Intersect.Intersection.BrepPlane(CType(vBrepToClone, Rhino.Geometry.Brep), vPlanes(i), ivTolerance, vCrvs, vProjectPt)
                     If vCrvs Is Nothing OrElse vCrvs.Length = 0 Then Exit Try
                     If vCrvs.Length > 1 Then
-                        Dim vCurves005 As New List(Of Curve)
+                        Dim vSectionCurves As New List(Of Curve)
                         For c As Integer = 0 To vCrvs.Length - 1
-                            vCurves005.Add(vCrvs(c))
+                            vSectionCurves.Add(vCrvs(c))
                         Next
                         ' Joining can still leave several curves when the cut has separate loops.
                         ' The section is picked from them below.
-                        vCrvs = Rhino.Geometry.Curve.JoinCurves(vCurves005, ivTolerance)
+                        vCrvs = Rhino.Geometry.Curve.JoinCurves(vSectionCurves, ivTolerance)
                     End If
                 ElseIf vBrepToClone.ObjectType = Rhino.DocObjects.ObjectType.Mesh Then
                     vPolylines = Rhino.Geometry.Intersect.Intersection.MeshPlane(CType(vBrepToClone, Rhino.Geometry.Mesh), vPlanes(i))
                     If vPolylines Is Nothing OrElse vPolylines.Length = 0 Then Exit Try
                     If vPolylines.Length > 1 Then
-                        Dim vCurves004 As New List(Of Curve)
+                        Dim vSectionCurves As New List(Of Curve)
                         For p As Integer = 0 To vPolylines.Length - 1
                             Dim vCrvPline As New PolylineCurve(vPolylines(p))
-                            vCurves004.Add(vCrvPline.ToNurbsCurve)
+                            vSectionCurves.Add(vCrvPline.ToNurbsCurve)
                         Next
-                        vCrvs = Rhino.Geometry.Curve.JoinCurves(vCurves004, ivTolerance)
+                        vCrvs = Rhino.Geometry.Curve.JoinCurves(vSectionCurves, ivTolerance)
                     Else
                         ' A single polyline is used as it is, without joining.
                         ReDim vCrvs(0)
