@@ -599,8 +599,7 @@ FalseExit:
             Dim Trans_OnPlan As Transform = Transform.PlanarProjection(_CPlane)
             P1_WP.Transform(Trans_OnPlan)
             P2_WP.Transform(Trans_OnPlan)
-            Dim DistanceInPlan As Double = P1_WP.DistanceTo(P2_WP)
-            WindowSize = DistanceInPlan
+            WindowSize = P1_WP.DistanceTo(P2_WP)
         Catch ex As System.Exception
             WindowSize = Double.NaN
         End Try

@@ -368,8 +368,7 @@ Public NotInheritable Class XYZIJKD
     End Function
 
     Public Function Plane() As Rhino.Geometry.Plane
-        Dim V As Rhino.Geometry.Plane = New Rhino.Geometry.Plane(_Location.Point3d, _Direction.Vector3d)
-        Return V
+        Return New Rhino.Geometry.Plane(_Location.Point3d, _Direction.Vector3d)
     End Function
 
     ''' <summary>

@@ -189,8 +189,7 @@ Public NotInheritable Class gp_GetSpline : Inherits GetPoint
 	Public Function RemoveLastPoint() As Boolean
 		Try
 			If _ThisCurvePoints.Count > 0 Then
-				Dim lvReturn As Boolean = _ThisCurvePoints.Remove(_ThisCurvePoints(_ThisCurvePoints.Count - 1))
-				Return lvReturn
+				Return _ThisCurvePoints.Remove(_ThisCurvePoints(_ThisCurvePoints.Count - 1))
 			End If
 		Catch ex As Exception
 			 
@@ -229,8 +228,7 @@ Public NotInheritable Class gp_GetSpline : Inherits GetPoint
 			End If
 			If ivCrvList.Count >= 3 Then
 				If ivCrvList(0).DistanceTo(ivCrvList(ivCrvList.Count - 1)) < _Tolerance Then
-					Dim lvOut As Curve = lib_Curve.ClosedSpline(ivCrvList, _Tolerance)
-					Return lvOut
+					Return lib_Curve.ClosedSpline(ivCrvList, _Tolerance)
 				Else
 					Return Rhino.Geometry.Curve.CreateInterpolatedCurve(ivCrvList, 3, CurveKnotStyle.Chord)
 				End If

@@ -229,8 +229,7 @@ Public NotInheritable Class gp_GetSplineOnSurface : Inherits GetPoint
 	Public Function RemoveLastPoint() As Boolean
 		Try
 			If _ThisCurvePoints.Count > 0 Then
-				Dim lvReturn As Boolean = _ThisCurvePoints.Remove(_ThisCurvePoints(_ThisCurvePoints.Count - 1))
-				Return lvReturn
+				Return _ThisCurvePoints.Remove(_ThisCurvePoints(_ThisCurvePoints.Count - 1))
 			End If
 		Catch ex As Exception
 			 

@@ -559,8 +559,7 @@ ExitSub:
             ' across the seam where needed, so the piece returned runs from ivEndPt back to
             ' ivStartPt. Reversing the copy first decides which of the two arcs between the points
             ' that is.
-            Dim ReturnCurve = iCrv.Trim(iParamB, iParamA)
-            Return ReturnCurve
+            Return iCrv.Trim(iParamB, iParamA)
         Catch ex As Exception
         End Try
 ReturnNothing:
@@ -574,8 +573,7 @@ ReturnNothing:
             _SubCurve.ClosestPoint(ivStartPoint, iParamA)
             Dim iParamB As Double
             _SubCurve.ClosestPoint(ivEndPoint, iParamB)
-            Dim ReturnCurve = _SubCurve.Trim(iParamA, iParamB)
-            Return ReturnCurve
+            Return _SubCurve.Trim(iParamA, iParamB)
         Catch ex As Exception
         End Try
 ReturnNothing:

@@ -322,7 +322,6 @@ ErrorHandler:
             Dim ip2 As Point3d
             Dim ip3 As Point3d
             Dim lvExt As Double
-            Dim intOptCenter As Boolean
             Dim bothEndLine As Line
             Dim maxminXLine As Line
             Dim nCurve As Curve
@@ -467,8 +466,7 @@ ErrorHandler:
             ' bBox comes from the same aligned curve, so its diagonal is long enough to carry
             ' zLine past the outline at both ends.
             lvExt = bBox.Diagonal.Length
-            intOptCenter = zLine.Extend(lvExt, lvExt)
-            If Not intOptCenter Then
+            If Not zLine.Extend(lvExt, lvExt) Then
                 Exit Function
             End If
 

@@ -359,8 +359,7 @@ Public NotInheritable Class lib_Cast
         Try
             If ivRhObj IsNot Nothing Then
                 ' The ObjRef refers to the document object; no geometry is copied.
-                Dim objref_rh = New ObjRef(ivRhObj)
-                Return objref_rh
+                Return New ObjRef(ivRhObj)
             End If
         Catch ex As Exception
 
@@ -396,8 +395,7 @@ Public NotInheritable Class lib_Cast
                 Dim pointcloud_rh = TryCast(ivRhObj.Geometry, PointCloud)
                 ' The copy is made through the PointCloud constructor rather than a Duplicate
                 ' call.
-                Dim pointcloud_dupl = New PointCloud(pointcloud_rh)
-                Return pointcloud_dupl
+                Return New PointCloud(pointcloud_rh)
             End If
         Catch ex As Exception
 
@@ -411,8 +409,7 @@ Public NotInheritable Class lib_Cast
                 Dim pointcloud_rh = TryCast(ivGeoObj, Rhino.Geometry.PointCloud)
                 ' The copy is made through the PointCloud constructor rather than a Duplicate
                 ' call.
-                Dim pointcloud_dupl = New PointCloud(pointcloud_rh)
-                Return pointcloud_dupl
+                Return New PointCloud(pointcloud_rh)
             End If
         Catch ex As Exception
 
@@ -465,8 +462,7 @@ Public NotInheritable Class lib_Cast
                 Dim textdot_rh = TryCast(ivRhObj.Geometry, Rhino.Geometry.TextDot)
                 ' The whole dot is duplicated. Geometry that is not a dot
                 ' makes textdot_rh Nothing, and Duplicate then throws.
-                Dim textdot_dupl = TryCast(textdot_rh.Duplicate, Rhino.Geometry.TextDot)
-                Return textdot_dupl
+                Return TryCast(textdot_rh.Duplicate, Rhino.Geometry.TextDot)
             End If
         Catch ex As Exception
 
@@ -480,8 +476,7 @@ Public NotInheritable Class lib_Cast
                 Dim textdot_rh = TryCast(ivGeoObj, Rhino.Geometry.TextDot)
                 ' Only Text and Point are carried over to the new dot. Geometry that is not a dot
                 ' makes textdot_rh Nothing, and reading Text then throws.
-                Dim textdot_dupl = New Rhino.Geometry.TextDot(textdot_rh.Text, textdot_rh.Point)
-                Return textdot_dupl
+                Return New Rhino.Geometry.TextDot(textdot_rh.Text, textdot_rh.Point)
             End If
         Catch ex As Exception
 

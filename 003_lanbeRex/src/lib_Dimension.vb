@@ -72,8 +72,7 @@ Public NotInheritable Class lib_Dimension
                                                                           vPtDimLocation,
                                                                           0)
 
-      Dim vLinearDimension As Geometry.LinearDimension = vLnkLinearDimension
-      Return vLinearDimension
+      Return vLnkLinearDimension
 
 
     Catch ex As Exception

@@ -492,8 +492,7 @@ TipProfilesErr:
         On Error GoTo TipProfileErr
 
         Dim key As String = "Software\Revware\ArmDLL\" + ivSerialNumber
-        Dim value As String = lib_Registry.GetValue(Microsoft.Win32.Registry.CurrentUser, key, "Current Tip")
-        Return value
+        Return lib_Registry.GetValue(Microsoft.Win32.Registry.CurrentUser, key, "Current Tip")
 
 TipProfileErr:
 

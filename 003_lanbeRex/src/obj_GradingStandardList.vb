@@ -138,8 +138,7 @@ Public NotInheritable Class obj_GradingStandardList : Implements IDisposable
                 iDefName = ivDefaultName + iDefNameProgr.ToString
             Loop While Me.Exists(iDefName)
             Dim iInc As New obj_LastIncrements
-            Dim iGDInc As New obj_GradingStandardItem(True, Guid.NewGuid.ToString, iDefName, iInc, False, 1.0, 50.0)
-            Return iGDInc
+            Return New obj_GradingStandardItem(True, Guid.NewGuid.ToString, iDefName, iInc, False, 1.0, 50.0)
         Catch ex As Exception
         End Try
         Return Nothing
