@@ -411,7 +411,7 @@ FalseExit:
         _ThisInterpCrv = Nothing
         _CapturePoints = New List(Of XYZIJKD)
         ' Overwritten by the constructor argument.
-        _Tolerance = 0.001
+        _Tolerance = cDefaultTolerance
         _ActiveView = Nothing
         _CPlane = Plane.Unset
     End Sub
@@ -530,7 +530,7 @@ Public NotInheritable Class gp_GetInfiniteLine
     ''' Determine if the output is valid with default tolerance.
     ''' </summary>
     Public Function IsValid() As Boolean
-        Return IsValid(0.001)
+        Return IsValid(cDefaultTolerance)
     End Function
     ''' <summary>
     ''' Determine if the output is valid with specific tolerance.
@@ -668,7 +668,7 @@ Public NotInheritable Class gp_GetLine
     ''' Determine if the output is valid with default tolerance.
     ''' </summary>
     Public Function IsValid() As Boolean
-        Return IsValid(0.001)
+        Return IsValid(cDefaultTolerance)
     End Function
     ''' <summary>
     ''' Determine if the output is valid with specific tolerance.

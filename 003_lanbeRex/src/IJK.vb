@@ -104,7 +104,7 @@ Public NotInheritable Class IJK
     ''' Delegates to the tolerance overload with 0.001, so nearly equal vectors compare equal.
     ''' </summary>
     Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

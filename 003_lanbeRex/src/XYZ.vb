@@ -147,7 +147,7 @@ DiscardBadItem:
 #End Region
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>
@@ -603,7 +603,7 @@ DiscardBadItem:
 #End Region
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

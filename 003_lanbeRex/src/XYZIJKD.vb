@@ -171,7 +171,7 @@ Public NotInheritable Class XYZIJKD
     ''' Delegates to the tolerance overload with 0.001.
     ''' </summary>
     Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

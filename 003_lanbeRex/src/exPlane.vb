@@ -215,7 +215,7 @@ Partial Public NotInheritable Class exPlane
     ''' Delegates to the overload with fixed tolerances.
     ''' </summary>
     Public Overloads Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001, 1.0)
+        Return Me.Equals(obj, cDefaultTolerance, 1.0)
     End Function
 
     ''' <summary>

@@ -210,7 +210,7 @@ Public NotInheritable Class gp_GetSpline : Inherits GetPoint
 		_CurrentPoint = Point3d.Unset
 		_ThisCurve = Nothing
 		_ThisCurvePoints = New List(Of Point3d)
-		_Tolerance = 0.001
+		_Tolerance = cDefaultTolerance
 		_ActiveView = Nothing
 		_CPlane = Plane.Unset
 	End Sub

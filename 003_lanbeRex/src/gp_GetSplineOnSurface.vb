@@ -250,7 +250,7 @@ Public NotInheritable Class gp_GetSplineOnSurface : Inherits GetPoint
 		_CurrentPoint = Point3d.Unset
 		_ThisCurve = Nothing
 		_ThisCurvePoints = New List(Of XYZIJKD)
-		_Tolerance = 0.001
+		_Tolerance = cDefaultTolerance
 		_ToleranceAngle = 1
 		_ActiveView = Nothing
 		_ViewPlane = Plane.Unset

@@ -170,7 +170,7 @@ InvalidInputs:
         _ActiveView = Nothing
         _CPlane = Plane.Unset
         ' Default used until the constructor overwrites it with the given tolerance.
-        _Tolerance = 0.001
+        _Tolerance = cDefaultTolerance
     End Sub
 
     Private Function GetSubCurve(ByVal ivEndPoint As Point3d) As Curve

@@ -164,7 +164,7 @@ InvalidInputs:
         End If
         _Breps = New List(Of Brep)
         _BrepBBox = BoundingBox.Unset
-        _Tolerance = 0.001
+        _Tolerance = cDefaultTolerance
         _Direction = Vector3d.Unset
         _CursorLocation = Point3d.Unset
     End Sub

@@ -442,7 +442,7 @@ ReturnFalse:
         _Textbox = Nothing
         _PtScreen = System.Drawing.Point.Empty
         ' The constructor overwrites this with ivTolerance.
-        _Tolerance = 0.001
+        _Tolerance = cDefaultTolerance
     End Sub
 
     Private Sub UpdateObjects()

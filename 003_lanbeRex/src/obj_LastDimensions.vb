@@ -66,7 +66,7 @@ Partial Public NotInheritable Class obj_LastDimensions
     End Function
     Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Compares with a tolerance of 0.001.
-        Return [Equals](obj, 0.001)
+        Return [Equals](obj, cDefaultTolerance)
     End Function
 
     ''' <summary>
@@ -176,7 +176,7 @@ Partial Public NotInheritable Class obj_LastDimensions
     End Property
 
     Public Overloads Function IsValid() As Boolean
-        Return IsValid(0.001)
+        Return IsValid(cDefaultTolerance)
     End Function
     Public Overloads Function IsValid(ByVal ivTolerance As Double) As Boolean
         Try

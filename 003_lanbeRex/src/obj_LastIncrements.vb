@@ -68,7 +68,7 @@ Public NotInheritable Class obj_LastIncrements : Implements IDisposable
         Return Nothing
     End Function
     Overrides Function Equals(obj As Object) As Boolean
-        Return Equals(obj, 0.001)
+        Return Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

@@ -66,7 +66,7 @@ Public NotInheritable Class obj_Sample
     End Function
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

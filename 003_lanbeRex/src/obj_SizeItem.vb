@@ -120,7 +120,7 @@ _Error:
 
     Public Overrides Function Equals(obj As Object) As Boolean
         ' Compares through the overload with a tolerance of 0.001.
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

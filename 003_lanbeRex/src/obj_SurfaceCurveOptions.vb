@@ -69,7 +69,7 @@ Partial Public NotInheritable Class obj_SurfaceCurveOptions : Implements IDispos
     End Sub
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Compares through the two-argument overload with a tolerance of 0.001.
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>
