@@ -588,7 +588,7 @@ Partial Public NotInheritable Class obj_CommandList
         End Try
     End Sub
     Overrides Function Equals(ByVal obj As Object) As Boolean
-        Return Equals(obj, cDefaultTolerance, 1.0)
+        Return Equals(obj, cDefaultTolerance, cDefaultToleranceAngle)
     End Function
     ''' <summary>
     ''' True when obj is an obj_CommandList with as many commands, each equal within the tolerances

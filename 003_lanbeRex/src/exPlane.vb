@@ -215,7 +215,7 @@ Partial Public NotInheritable Class exPlane
     ''' Delegates to the overload with fixed tolerances.
     ''' </summary>
     Public Overloads Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, cDefaultTolerance, 1.0)
+        Return Me.Equals(obj, cDefaultTolerance, cDefaultToleranceAngle)
     End Function
 
     ''' <summary>

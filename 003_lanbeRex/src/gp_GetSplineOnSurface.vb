@@ -251,7 +251,7 @@ Public NotInheritable Class gp_GetSplineOnSurface : Inherits GetPoint
 		_ThisCurve = Nothing
 		_ThisCurvePoints = New List(Of XYZIJKD)
 		_Tolerance = cDefaultTolerance
-		_ToleranceAngle = 1
+		_ToleranceAngle = cDefaultToleranceAngle
 		_ActiveView = Nothing
 		_ViewPlane = Plane.Unset
 

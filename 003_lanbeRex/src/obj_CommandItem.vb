@@ -108,7 +108,7 @@ Partial Public NotInheritable Class obj_CommandItem
     ''' uses to recognise world planes.
     ''' </summary>
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        Return Equals(obj, cDefaultTolerance, 1.0)
+        Return Equals(obj, cDefaultTolerance, cDefaultToleranceAngle)
     End Function
 
     ''' <summary>
@@ -424,11 +424,11 @@ Partial Public NotInheritable Class obj_CommandItem
                 If p Is Nothing = False AndAlso p.IsValid Then
                     ' Tested in the order YZ, ZX, XY; the first match within tolerance names the
                     ' plane, and any other valid plane is Custom.
-                    If p.Equals(Rhino.Geometry.Plane.WorldYZ, cDefaultTolerance, 1.0) = True Then
+                    If p.Equals(Rhino.Geometry.Plane.WorldYZ, cDefaultTolerance, cDefaultToleranceAngle) = True Then
                         sPlane = "WorldYZ"
-                    ElseIf p.Equals(Rhino.Geometry.Plane.WorldZX, cDefaultTolerance, 1.0) = True Then
+                    ElseIf p.Equals(Rhino.Geometry.Plane.WorldZX, cDefaultTolerance, cDefaultToleranceAngle) = True Then
                         sPlane = "WorldZX"
-                    ElseIf p.Equals(Rhino.Geometry.Plane.WorldXY, cDefaultTolerance, 1.0) = True Then
+                    ElseIf p.Equals(Rhino.Geometry.Plane.WorldXY, cDefaultTolerance, cDefaultToleranceAngle) = True Then
                         sPlane = "WorldXY"
                     Else : sPlane = "Custom"
                     End If
