@@ -80,7 +80,7 @@ Public NotInheritable Class IJK
     End Sub
 
     Public Overrides Function ToString() As String
-        ToString = ToString(12)
+        ToString = ToString(cDefaultDecimalResolution)
     End Function
 
     ''' <summary>

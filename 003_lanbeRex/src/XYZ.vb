@@ -115,7 +115,7 @@ DiscardBadItem:
     Public Overrides Function ToString() As String
 
         ' The default output uses 12 decimal places.
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
 
     End Function
 
@@ -574,7 +574,7 @@ DiscardBadItem:
     ''' </summary>
     Public Overrides Function ToString() As String
 
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
 
     End Function
 

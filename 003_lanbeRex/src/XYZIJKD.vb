@@ -144,7 +144,7 @@ Public NotInheritable Class XYZIJKD
     End Sub
 
     Public Overrides Function ToString() As String
-        ToString = ToString(12)
+        ToString = ToString(cDefaultDecimalResolution)
     End Function
 
     ''' <summary>

@@ -186,7 +186,7 @@ Partial Public NotInheritable Class exPlane
 
 
     Public Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
 
     ''' <summary>

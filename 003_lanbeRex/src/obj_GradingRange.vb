@@ -98,7 +98,7 @@ ErrorHandler:
 	Public Overrides Function ToString() As String
 		' Uses a resolution of 12 decimals. The output is the compact form that TryParse reads
 		' back.
-		Return Me.ToString(12)
+		Return Me.ToString(cDefaultDecimalResolution)
 	End Function
 
 	Public Overloads Function ToString(ivDecimalResolution As Integer) As String

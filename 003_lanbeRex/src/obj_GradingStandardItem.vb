@@ -68,7 +68,7 @@ Public NotInheritable Class obj_GradingStandardItem : Implements IDisposable
     End Sub
 
     Public Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
     ''' <summary>
     ''' The field order must match the indexes in TryParse. A UserName containing "~" adds fields

@@ -66,7 +66,7 @@ Public NotInheritable Class obj_GradingSystemItem
         _Increments = LWH.Unset
     End Sub
     Public Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
     ''' <summary>
     ''' The output is Id~UserName~Increments~Minimum~Maximum. Increments use twice the resolution:

@@ -38,7 +38,7 @@ Public NotInheritable Class obj_LastDimensionList
     End Sub
 
     Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
     Overloads Function ToString(ByVal ivDecimalResolution As Integer) As String
         Try

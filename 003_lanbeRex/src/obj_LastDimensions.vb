@@ -44,7 +44,7 @@ Partial Public NotInheritable Class obj_LastDimensions
 
     Overrides Function ToString() As String
         ' Twelve decimal places unless a resolution is given.
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
     Overloads Function ToString(ByVal ivDecimalResolution As Integer) As String
         Try

@@ -49,7 +49,7 @@ Public NotInheritable Class obj_LastIncrements : Implements IDisposable
     End Sub
 
     Public Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
     ''' <summary>
     ''' The field order here must match the indexes read in TryParse. Returns Nothing if formatting

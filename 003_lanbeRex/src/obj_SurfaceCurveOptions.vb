@@ -83,7 +83,7 @@ Partial Public NotInheritable Class obj_SurfaceCurveOptions : Implements IDispos
     End Function
 
     Public Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
 
     ''' <summary>
