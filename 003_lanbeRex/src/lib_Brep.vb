@@ -258,10 +258,10 @@ Public Class lib_Brep
                     ' Each base object is projected onto along ivDirection. The curves from all
                     ' objects are collected into one list before joining.
                     vCrvs = Rhino.Geometry.Curve.ProjectToBrep(vCrv2Evaluate, vBrep, ivDirection, ivTolerance)
-                ElseIf ivBaseObjs(i).ObjectType = 1073741824 Then
+                ElseIf ivBaseObjs(i).ObjectType = Rhino.DocObjects.ObjectType.Extrusion Then
                     Dim vBrepment As Rhino.Geometry.Brep = lib_Cast.Extrusion(ivBaseObjs(i)).ToBrep
                     vCrvs = Rhino.Geometry.Curve.ProjectToBrep(vCrv2Evaluate, vBrepment, ivDirection, ivTolerance)
-                ElseIf ivBaseObjs(i).ObjectType = 262144 Then
+                ElseIf ivBaseObjs(i).ObjectType = Rhino.DocObjects.ObjectType.SubD Then
                     Dim vBrepment As Rhino.Geometry.Brep = lib_Cast.SubD(ivBaseObjs(i)).ToBrep(Rhino.Geometry.SubDToBrepOptions.Default)
                     vCrvs = Rhino.Geometry.Curve.ProjectToBrep(vCrv2Evaluate, vBrepment, ivDirection, ivTolerance)
                 ElseIf ivBaseObjs(i).ObjectType = Rhino.DocObjects.ObjectType.Surface Then
@@ -424,7 +424,7 @@ Public Class lib_Brep
             vBrepToClone = Nothing
             If ivSweepToClone.ObjectType = Rhino.DocObjects.ObjectType.Brep Then
                 vBrepToClone = CType(ivSweepToClone, Rhino.Geometry.Brep)
-            ElseIf ivSweepToClone.ObjectType = 1073741824 Then '---Extrusion
+            ElseIf ivSweepToClone.ObjectType = Rhino.DocObjects.ObjectType.Extrusion Then '---Extrusion
                 Dim vBrepment As Rhino.Geometry.Extrusion = lib_Cast.Extrusion(ivSweepToClone)
                 vBrepToClone = vBrepment.ToBrep
             ElseIf ivSweepToClone.ObjectType = Rhino.DocObjects.ObjectType.Surface Then '---Surface
@@ -434,7 +434,7 @@ Public Class lib_Brep
             ElseIf ivSweepToClone.ObjectType = Rhino.DocObjects.ObjectType.Mesh Then '---Mesh
                 Dim vBrepment As Rhino.Geometry.Mesh = lib_Cast.Mesh(ivSweepToClone)
                 vBrepToClone = vBrepment
-            ElseIf ivSweepToClone.ObjectType = 262144 Then '---Subd
+            ElseIf ivSweepToClone.ObjectType = Rhino.DocObjects.ObjectType.SubD Then '---Subd
                 Dim vBrepment As Rhino.Geometry.SubD = lib_Cast.SubD(ivSweepToClone)
                 vBrepToClone = vBrepment.ToBrep(Rhino.Geometry.SubDToBrepOptions.Default)
             End If
