@@ -115,7 +115,7 @@ DiscardBadItem:
     Public Overrides Function ToString() As String
 
         ' The default output uses 12 decimal places.
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
 
     End Function
 
@@ -147,7 +147,7 @@ DiscardBadItem:
 #End Region
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>
@@ -574,7 +574,7 @@ DiscardBadItem:
     ''' </summary>
     Public Overrides Function ToString() As String
 
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
 
     End Function
 
@@ -603,7 +603,7 @@ DiscardBadItem:
 #End Region
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>

@@ -144,7 +144,7 @@ Public NotInheritable Class XYZIJKD
     End Sub
 
     Public Overrides Function ToString() As String
-        ToString = ToString(12)
+        ToString = ToString(cDefaultDecimalResolution)
     End Function
 
     ''' <summary>
@@ -171,7 +171,7 @@ Public NotInheritable Class XYZIJKD
     ''' Delegates to the tolerance overload with 0.001.
     ''' </summary>
     Public Overloads Overrides Function Equals(ByVal obj As Object) As Boolean
-        Return Me.Equals(obj, 0.001)
+        Return Me.Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>
@@ -368,8 +368,7 @@ Public NotInheritable Class XYZIJKD
     End Function
 
     Public Function Plane() As Rhino.Geometry.Plane
-        Dim V As Rhino.Geometry.Plane = New Rhino.Geometry.Plane(_Location.Point3d, _Direction.Vector3d)
-        Return V
+        Return New Rhino.Geometry.Plane(_Location.Point3d, _Direction.Vector3d)
     End Function
 
     ''' <summary>

@@ -49,7 +49,7 @@ Public NotInheritable Class obj_LastIncrements : Implements IDisposable
     End Sub
 
     Public Overrides Function ToString() As String
-        Return ToString(12)
+        Return ToString(cDefaultDecimalResolution)
     End Function
     ''' <summary>
     ''' The field order here must match the indexes read in TryParse. Returns Nothing if formatting
@@ -68,7 +68,7 @@ Public NotInheritable Class obj_LastIncrements : Implements IDisposable
         Return Nothing
     End Function
     Overrides Function Equals(obj As Object) As Boolean
-        Return Equals(obj, 0.001)
+        Return Equals(obj, cDefaultTolerance)
     End Function
 
     ''' <summary>
