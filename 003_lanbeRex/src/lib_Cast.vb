@@ -474,9 +474,9 @@ Public NotInheritable Class lib_Cast
         Try
             If ivGeoObj IsNot Nothing Then
                 Dim textdot_rh = TryCast(ivGeoObj, Rhino.Geometry.TextDot)
-                ' Only Text and Point are carried over to the new dot. Geometry that is not a dot
-                ' makes textdot_rh Nothing, and reading Text then throws.
-                Return New Rhino.Geometry.TextDot(textdot_rh.Text, textdot_rh.Point)
+                ' The whole dot is duplicated. Geometry that is not a dot
+                ' makes textdot_rh Nothing, and Duplicate then throws.
+                Return TryCast(textdot_rh.Duplicate, Rhino.Geometry.TextDot)
             End If
         Catch ex As Exception
 
