@@ -484,7 +484,7 @@ Partial Public NotInheritable Class obj_CommandItem
             If TypeOf Plane Is exPlane Then
                 ivPlane = Plane
             Else : ivPlane = exPlane.WorldXY
-                System.Diagnostics.Debugger.Break()
+                If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             End If
             Dim ivGeoPlane As Rhino.Geometry.Plane = ivPlane.Plane()
             ' Point is read before the command is chosen, so a Nothing Point makes every command,
@@ -725,16 +725,17 @@ Partial Public NotInheritable Class obj_CommandItem
                         iovInitialCurve = iovInitialCurve.Extend(ivCurveEnd, Me._Value, Rhino.Geometry.CurveExtensionStyle.Line)
                     Else
                         ' Point is used only as a direction: the target lies Value away from the
-                        ' curve start along it, whatever the point's own length.
+                        ' curve end being extended along it, whatever the point's own length.
                         Dim straightPlaneForRetract As Vector3d = New Vector3d(Me._Point.Point3d.X, Me._Point.Point3d.Y, Me._Point.Point3d.Z)
-                        Dim newLineForRetract As Line = New Line(iovInitialCurve.PointAtStart, straightPlaneForRetract, Me._Value)
+                        Dim extendedEndPoint As Point3d = If(ivCurveEnd = CurveEnd.Start, iovInitialCurve.PointAtStart, iovInitialCurve.PointAtEnd)
+                        Dim newLineForRetract As Line = New Line(extendedEndPoint, straightPlaneForRetract, Me._Value)
                         Dim curvea As Curve = iovInitialCurve.Extend(ivCurveEnd, rhinoExtensionStyle, newLineForRetract.To)
                         ' An extension adding more than 1.5 × Value is rejected and the opposite
                         ' direction is tried once; e.g. Value 10 allows at most 15 extra length.
                         ' If both fail the step returns False.
                         If curvea.GetLength() > iovInitialCurve.GetLength() + Me._Value * 1.5 Then
                             straightPlaneForRetract.Reverse()
-                            newLineForRetract = New Line(iovInitialCurve.PointAtStart, straightPlaneForRetract, Me._Value)
+                            newLineForRetract = New Line(extendedEndPoint, straightPlaneForRetract, Me._Value)
                             curvea = iovInitialCurve.Extend(ivCurveEnd, rhinoExtensionStyle, newLineForRetract.To)
                             If curvea.GetLength() > iovInitialCurve.GetLength() + Me._Value * 1.5 Then
                                 Return False
