@@ -123,7 +123,8 @@ Public NotInheritable Class lib_Forms
     Public Shared Sub DragDrop_DragDrop(ByVal ivTreeView As TreeView, ByVal ivE As System.Windows.Forms.DragEventArgs)
 
         ' The dragged node is copied as the last child of the node under the pointer, and then the
-        ' original is removed.
+        ' original is removed. A drop on the node itself or on one of its descendants changes
+        ' nothing.
         Try
             '... Pega a informação sobre o item arrastado para uma variável
 
@@ -135,6 +136,11 @@ Public NotInheritable Class lib_Forms
 
             'Objeto do item arrastado
             Dim rvObjectClone As TreeNode = CType(ivE.Data.GetData("System.Windows.Forms.TreeNode"), TreeNode)
+            Dim rvParent As TreeNode = rvNodeAtual
+            Do Until rvParent Is Nothing
+                If rvParent Is rvObjectClone Then Exit Sub
+                rvParent = rvParent.Parent
+            Loop
 
             '... Cria uma cópia do item arrastado
             Dim rvNode As TreeNode = CType(rvObjectClone.Clone, TreeNode)
@@ -460,12 +466,11 @@ Public NotInheritable Class lib_Forms
 
         Public Function Compare(ByVal ivX As Object, ByVal ivY As Object) As Integer Implements IComparer.Compare
 
-            ' Switches the calling thread's culture to en-US, and it stays switched after sorting.
-            ' Number and date detection and string comparison therefore follow en-US rules,
-            ' whatever the user's locale.
-            If System.Threading.Thread.CurrentThread.CurrentCulture.Name <> mcConstCultureInfo Then
-                System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo(mcConstCultureInfo)
-            End If
+            ' Switches the calling thread's culture to en-US until this comparison ends. Number
+            ' and date detection and string comparison therefore follow en-US rules, whatever the
+            ' user's locale.
+            Dim rvCulture As CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+            System.Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo(mcConstCultureInfo)
 
             Try
                 Dim rvItemX As ListViewItem = CType(ivX, ListViewItem)
@@ -490,7 +495,7 @@ Public NotInheritable Class lib_Forms
                     ' Numbers are compared only when both values are numeric, and dates only when
                     ' both are dates. Mixed values fall back to a text comparison.
                     If IsNumeric(rvValueX) And IsNumeric(rvValueY) Then
-                        Return Val(rvValueX).CompareTo(Val(rvValueY))
+                        Return CDbl(rvValueX).CompareTo(CDbl(rvValueY))
                     ElseIf IsDate(rvValueX) And IsDate(rvValueY) Then
                         Return Date.Parse(rvValueX).CompareTo(Date.Parse(rvValueY))
                     Else
@@ -501,7 +506,7 @@ Public NotInheritable Class lib_Forms
                 'Senão, a ordenação é descendente
                 If IsNumeric(rvValueX) And IsNumeric(rvValueY) Then
                     ' Descending order swaps the operands rather than negating the result.
-                    Return Val(rvValueY).CompareTo(Val(rvValueX))
+                    Return CDbl(rvValueY).CompareTo(CDbl(rvValueX))
                 ElseIf IsDate(rvValueX) And IsDate(rvValueY) Then
                     Return Date.Parse(rvValueY).CompareTo(Date.Parse(rvValueX))
                 Else
@@ -509,6 +514,8 @@ Public NotInheritable Class lib_Forms
                 End If
 
             Catch ex As Exception
+            Finally
+                System.Threading.Thread.CurrentThread.CurrentCulture = rvCulture
             End Try
             ' Returned when a comparison throws.
             Return -1

@@ -418,7 +418,7 @@ Public NotInheritable Class obj_Dictionary
     ''' <param name="ivName">String - The name of the language to convert</param>
     ''' <returns>LCID of the language</returns>
     ''' <remarks></remarks>
-    Public Shared Function StringToLCID(ivName As Integer) As Integer
+    Public Shared Function StringToLCID(ivName As String) As Integer
         Try
             Return New CultureInfo(ivName).LCID
         Catch ex As Exception
