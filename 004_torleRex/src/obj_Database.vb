@@ -1415,25 +1415,25 @@ SetAsDefault:
 
 		Dim Result As String = ""
 
-		If ivColumn.DataType.Name = "SqlBinary" Or ivColumn.DataType.Name = "SqlBytes" Or ivColumn.DataType.Name = "Byte" Then
+		If ivColumn.DataType.Name = "SqlBinary" Or ivColumn.DataType.Name = "SqlBytes" Then
 			Result = "binary"
 			' A length from 1 to 8000 is kept; the default MaxLength of -1 or anything larger
-			' gives MAX.
+			' gives varbinary(MAX), as binary takes no MAX.
 			If ivColumn.MaxLength > 0 And ivColumn.MaxLength <= 8000 Then
 				Result &= "(" & ivColumn.MaxLength.ToString & ")"
 			Else
-				Result &= "(MAX)"
+				Result = "varbinary(MAX)"
 			End If
 		ElseIf ivColumn.DataType.Name = "SqlBoolean" Or ivColumn.DataType.Name = "Boolean" Then
 			Result = "bit"
-		ElseIf ivColumn.DataType.Name = "SqlByte" Then
+		ElseIf ivColumn.DataType.Name = "SqlByte" Or ivColumn.DataType.Name = "Byte" Then
 			Result = "tinyint"
 		ElseIf ivColumn.DataType.Name = "SqlChars" Or ivColumn.DataType.Name = "Char" Then
 			Result = "char"
 			If ivColumn.MaxLength > 0 And ivColumn.MaxLength <= 8000 Then
 				Result &= "(" & ivColumn.MaxLength.ToString & ")"
 			Else
-				Result &= "(MAX)"
+				Result = "varchar(MAX)"
 			End If
 		ElseIf ivColumn.DataType.Name = "SqlDateTime" Or ivColumn.DataType.Name = "DateTime" Then
 			Result = "datetime"

@@ -41,6 +41,14 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub ColumnTypesWithoutALengthGiveTypesTheServerTakes()
+        Dim lvTable As New DataTable()
+        Assert.Equal("tinyint", obj_Database.SqlTypesToString(lvTable.Columns.Add("Width", GetType(Byte))))
+        Assert.Equal("varchar(MAX)", obj_Database.SqlTypesToString(lvTable.Columns.Add("Side", GetType(Char))))
+        Assert.Equal("varbinary(MAX)", obj_Database.SqlTypesToString(lvTable.Columns.Add("Scan", GetType(SqlTypes.SqlBinary))))
+    End Sub
+
+    <Fact>
     Public Sub XQueriesBuildTheConnectionStringBeforeConnecting()
         ' A file connection goes through LocalDB, which Mono refuses at once, so the connection
         ' string's Connect Timeout of 30 s is never waited out.
