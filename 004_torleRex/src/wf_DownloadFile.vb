@@ -169,7 +169,8 @@ Public NotInheritable Class wf_DownloadFile
                 If Me.Visible = True Then
                     ' Invoke runs the update on the form's thread. The update is skipped while the
                     ' form is not visible.
-                    Me.pbProgress.Invoke(New pbProgress_Value_Delegate(AddressOf pbProgress_Value), CInt(Math.Truncate(lvProgress).ToString()))
+                    ' Without a content length (total -1) there is no percentage for the bar.
+                    If lvTotalBytes > 0 Then Me.pbProgress.Invoke(New pbProgress_Value_Delegate(AddressOf pbProgress_Value), CInt(Math.Truncate(lvProgress).ToString()))
                     Me.lbProgress.Invoke(New lbProgress_Text_Delegate(AddressOf lbProgress_Text), String.Format(Me._Dictionary.Get("Receibed {0} of {1}"), BytesToWord(lvBytesReceived), BytesToWord(lvTotalBytes)))
                 End If
                 ' Each event is raised only for the count that actually changed, after its field

@@ -49,6 +49,13 @@ Public Class WebTests
             Assert.Equal(lib_Web.eDownloadResult.Success, lib_Web.DownloadFile("http://127.0.0.1:8766/chunked.txt", _Folder, _Folder, New obj_Dictionary()))
             Assert.Equal("1,2,3", File.ReadAllText(Path.Combine(_Folder.FullName, "chunked.txt")))
             Assert.Equal(lib_Web.eDownloadResult.DownloadFailed, lib_Web.DownloadFile("http://127.0.0.1:8766/broken.txt", _Folder, _Folder, New obj_Dictionary()))
+            ' The download form shown, as its progress bar is then updated.
+            Using lvForm As New wf_DownloadFile("http://127.0.0.1:8766/chunked.txt", _Folder, New obj_Dictionary())
+                lvForm.Show()
+                lvForm.DownloadFile()
+                Assert.True(WaitFor(Function() lvForm.Result <> lib_Web.eDownloadResult.Unset))
+                Assert.Equal(lib_Web.eDownloadResult.Success, lvForm.Result)
+            End Using
         End Using
     End Sub
 
