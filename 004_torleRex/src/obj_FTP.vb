@@ -765,8 +765,8 @@ Rejected:
                 Next
 
                 ' A detailed Unix-style listing line has nine space-separated fields. Stop pauses
-                ' in the debugger on any line that doesn't match.
-                If iv_List.Count <> 9 Then
+                ' in an attached debugger on any line that doesn't match.
+                If iv_List.Count <> 9 AndAlso System.Diagnostics.Debugger.IsAttached Then
                     Stop
                 End If
             Next
