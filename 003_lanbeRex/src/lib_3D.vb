@@ -588,11 +588,11 @@ Public NotInheritable Class lib_3D
                     End If
                 Next
 
-                ' we project the center on the breps
+                ' we project the vertex line on the breps
                 Dim vCenterList As New List(Of Point3d)
-                vCenterList.Add(vSpsGeometryBBox.Center)
-                ' Breps are sampled by projecting the box center along this vertex's line
-                ' direction.
+                vCenterList.Add(vLine2.From)
+                ' Breps are sampled by projecting a point of this vertex's line along its
+                ' direction, so their hits lie on the line as the mesh hits do.
                 vPoints = Intersect.Intersection.ProjectPointsToBreps(vBreps, vCenterList, vLine2.Direction, ivTolerance)
                 If Not vPoints Is Nothing AndAlso vPoints.Length > 0 Then
                     For k As Integer = 0 To vPoints.Length - 1
@@ -1353,9 +1353,9 @@ Public NotInheritable Class lib_3D
         RhinoDoc.ActiveDoc.Views.RedrawEnabled = False
         RhinoDoc.ActiveDoc.Objects.UnselectAll()
         Try
-            If ivCaptiveObjs Is Nothing OrElse ivCaptiveObjs.Count = 0 Then Return Nothing
-            If Not vBBox.IsValid Then Return Nothing
-            If Not ivPointCount.IsValid Then Return Nothing
+            If ivCaptiveObjs Is Nothing OrElse ivCaptiveObjs.Count = 0 Then Exit Try
+            If Not vBBox.IsValid Then Exit Try
+            If Not ivPointCount.IsValid Then Exit Try
             If ivDecimalResolution < 0 Then ivDecimalResolution = 0
 
             ' vars
@@ -1421,11 +1421,11 @@ Public NotInheritable Class lib_3D
             ' dialogs. The world Top construction plane makes the typed coordinates world
             ' coordinates.
             vVal = RhinoApp.RunScript("!-_CPlane _World _Top", False)
-            If Not vVal Then Return Nothing
+            If Not vVal Then Exit Try
             ' The options are given in the order the command prompts for them.
             RhinoApp.RunScript("!-_CageEdit " & vDeformationType & "_Rectangle " & vPoint1 & " " & vPoint2 & " _UPointCount=" & vControlPointsX & " _VPointCount=" & vControlPointsY & " _UDegree=" & vXDegree & " _VDegree=" & vYDegree & " _Enter _Global", False)
 
-            If Not vVal Then Return Nothing
+            If Not vVal Then Exit Try
 
             vCageObject = Nothing
             vAfterObjs = RhinoDoc.ActiveDoc.Objects.FindByObjectType(ObjectType.Cage)
@@ -1458,6 +1458,7 @@ Public NotInheritable Class lib_3D
         Catch ex As Exception
 
         End Try
+        RhinoDoc.ActiveDoc.Objects.UnselectAll()
         RhinoDoc.ActiveDoc.Views.RedrawEnabled = True
         Return Nothing
 
@@ -1474,9 +1475,9 @@ Public NotInheritable Class lib_3D
         RhinoDoc.ActiveDoc.Views.RedrawEnabled = False
         RhinoDoc.ActiveDoc.Objects.UnselectAll()
         Try
-            If ivCaptiveObjs Is Nothing OrElse ivCaptiveObjs.Count = 0 Then Return Nothing
-            If Not vBBox.IsValid Then Return Nothing
-            If Not ivPointCount.IsValid Then Return Nothing
+            If ivCaptiveObjs Is Nothing OrElse ivCaptiveObjs.Count = 0 Then Exit Try
+            If Not vBBox.IsValid Then Exit Try
+            If Not ivPointCount.IsValid Then Exit Try
             If ivDecimalResolution < 0 Then ivDecimalResolution = 0
             ' vars
             Dim vCageObject As DocObjects.RhinoObject
@@ -1542,13 +1543,13 @@ Public NotInheritable Class lib_3D
                 ivCaptiveObjs(i).Select(True)
             Next
             vVal = RhinoApp.RunScript("!-_CPlane _World _Top", False)
-            If Not vVal Then Return Nothing
+            If Not vVal Then Exit Try
             RhinoApp.RunScript("!-_CageEdit " & vDeformationType & "_BoundingBox _World " &
                                 " _XPointCount=" & vControlPointsX & " _YPointCount=" & vControlPointsY & " _ZPointCount=" & vControlPointsZ &
                                 " _XDegree=" & vXDegree & " _YDegree=" & vYDegree & " _ZDegree=" & vZDegree &
                                 " _Enter _Global", False)
 
-            If Not vVal Then Return Nothing
+            If Not vVal Then Exit Try
             vCageObject = Nothing
             vAfterObjs = RhinoDoc.ActiveDoc.Objects.FindByObjectType(ObjectType.Cage)
             For i As Integer = 0 To vAfterObjs.Length - 1
@@ -1576,6 +1577,7 @@ Public NotInheritable Class lib_3D
         Catch ex As Exception
 
         End Try
+        RhinoDoc.ActiveDoc.Objects.UnselectAll()
         RhinoDoc.ActiveDoc.Views.RedrawEnabled = True
         Return Nothing
 

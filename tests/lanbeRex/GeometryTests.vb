@@ -44,6 +44,19 @@ Public Class GeometryTests
     End Sub
 
     <Fact>
+    Public Sub CageScriptThatFailsTurnsRedrawBackOnAndLeavesNothingSelected()
+        Dim lvDoc As New RhinoDoc()
+        Dim lvCaptive As New List(Of DocObjects.RhinoObject) From {lvDoc.Objects.Find(lvDoc.Objects.AddLine(New Line(New Point3d(0, 0, 0), New Point3d(1, 1, 1))))}
+        Dim lvBox As New BoundingBox(New Point3d(0, 0, 0), New Point3d(1, 1, 1))
+        Assert.Null(lib_3D.CageRectangle_Script(lvCaptive, False, lvBox, New Point2d(4, 4), 2))
+        Assert.True(lvDoc.Views.RedrawEnabled)
+        Assert.Equal(0, lvDoc.Objects.UnselectAll())
+        Assert.Null(lib_3D.CageBoundingBox_Script(lvCaptive, False, lvBox, New Point3d(4, 4, 4), 2))
+        Assert.True(lvDoc.Views.RedrawEnabled)
+        Assert.Equal(0, lvDoc.Objects.UnselectAll())
+    End Sub
+
+    <Fact>
     Public Sub SurfaceArrowsFillEveryRowInsideTheEdges()
         Dim lvSurface As Surface = Surface.CreateExtrusion(New LineCurve(New Point3d(0, 0, 0), New Point3d(10, 0, 0)), New Vector3d(0, 10, 0))
         Dim lvArrows As List(Of DirectionArrow) = lib_3D.RenderArrows(lvSurface, Vector3d.ZAxis, 5)
