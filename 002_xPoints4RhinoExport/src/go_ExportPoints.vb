@@ -1842,8 +1842,12 @@ ReturnError:
             iovNormalFromObject = True
             ' The plane origin is xNormalOnObj as returned by NormalAt, not ivLocation. Thickness
             ' is later measured between such origins.
-            xCombinePlane = New Plane(xNormalOnObj, ivTangent, xNormalIJK)
-            xCombinePlane.Rotate(Math.PI * -0.5, xCombinePlane.XAxis)
+            If ivTangent.IsValid Then
+                xCombinePlane = New Plane(xNormalOnObj, ivTangent, xNormalIJK)
+                xCombinePlane.Rotate(Math.PI * -0.5, xCombinePlane.XAxis)
+            Else
+                xCombinePlane = New Plane(xNormalOnObj, xNormalIJK)
+            End If
             GetPlaneAt = xCombinePlane
             Exit Function
         Catch ex As Exception
