@@ -413,7 +413,7 @@ Public NotInheritable Class obj_Dictionary
     End Function
 
     ''' <summary>
-    ''' Gets the LCID corresponding to the native name of a language
+    ''' Gets the LCID corresponding to the culture name of a language, such as pt-BR
     ''' </summary>
     ''' <param name="ivName">String - The name of the language to convert</param>
     ''' <returns>LCID of the language</returns>
